@@ -373,12 +373,10 @@ Public Class GDContractDevice
                 ' primary key, and there is one single-field index per foreign key.
                 Case ISAFObjectAttributeEnum.sabDefaultIndex
                     Dim aa As Mellaria.SAF.SAFParamsTypeLib.ISAFParams = mSAFConnect.Parent.newISAFParams
-                    With ServFunctions.SAFServFunctions
-                        .ParamsValue(aa, "Clustered") = "ID"
-                        .ParamsValue(aa, "Primary") = "ID"
-                        .ParamsValue(aa, "I_GDContractDevice_IDGDCONTRACT", "Field_1") = "IDGDCONTRACT"
-                        .ParamsValue(aa, "I_GDContractDevice_IDGRDEVICETYPE", "Field_1") = "IDGRDEVICETYPE"
-                    End With
+                    ServFunctions.SAFServFunctions.ParamsValue(aa, "Clustered") = "ID"
+                    ServFunctions.SAFServFunctions.ParamsValue(aa, "Primary") = "ID"
+                    ServFunctions.SAFServFunctions.ParamsValue(aa, "I_GDContractDevice_IDGDCONTRACT", "Field_1") = "IDGDCONTRACT"
+                    ServFunctions.SAFServFunctions.ParamsValue(aa, "I_GDContractDevice_IDGRDEVICETYPE", "Field_1") = "IDGRDEVICETYPE"
                     Return aa
                 Case ISAFObjectAttributeEnum.sabLinks
                     ' This is a 2x3 Object array with bounds 0..1 and 0..2. Each row holds a

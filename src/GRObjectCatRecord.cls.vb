@@ -397,7 +397,7 @@ Public Class GRObjectCatRecord
     End Property
 
     Private Property ISAFObject_Item(ByVal pIndex As String) As Object _
-        Implements ISAFObject.Item
+        Implements ISAFObject.Field
 
         Get
             
@@ -572,7 +572,7 @@ Public Class GRObjectCatRecord
     End Property
 
     Private Property ISAFObject_Item(ByVal index As ISAFObjectAttributeEnum) As Object _
-        Implements ISAFObject.Item
+        Implements ISAFObject.Attributes
             
         Get
             

@@ -634,10 +634,6 @@ Public Class GRObjectCatRow
         End Set
     End Property
 
-    Private Function Evaluate(ByVal value As String) As Object Implements ISAFObject.Evaluate
-        Return mData.Evaluate(value)
-    End Function
-
 #End Region
 
 End Class
