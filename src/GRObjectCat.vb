@@ -246,7 +246,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         If errtext <> "" Then
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.isafObjectProcessInProgress) = False
-            mData.Attributes(ISAFObjectAttributeEnum.isafErrorDescription) = errtext
+            mErrorDescription = errtext
             Return False
         End If
 
