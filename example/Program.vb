@@ -75,16 +75,12 @@ Module Program
         Return (From f As ISAFField In obj.Fields.Cast(Of ISAFField)() Where f.FType <> SAFDataType.SAFLink Select f.Name).ToList()
     End Function
 
-    Private Sub PrintRow(ByVal obj As ISAFObject, ByVal names As List(Of String))
-        Console.WriteLine(String.Join(vbTab, names.Select(Function(n) Text(obj.Field(n)))))
-    End Sub
-
     ''' <summary>A line of field names (links left out), then a line per row from where the object stands.</summary>
     Private Sub List(ByVal obj As ISAFObject)
         Dim names As List(Of String) = FieldNames(obj)
         Console.WriteLine(String.Join(vbTab, names))
         Do While Not obj.EOF
-            PrintRow(obj, names)
+            Console.WriteLine(String.Join(vbTab, names.Select(Function(n) Text(obj.Field(n)))))
             obj.NextRec()
         Loop
     End Sub
@@ -129,9 +125,7 @@ Module Program
         ParamsValue(params, "ID", "1") = obj.Field("ID")
         ParamsValue(params, "DocObj") = obj
         obj.Execute("AfterUpdate", params)
-        Dim names As List(Of String) = FieldNames(obj)
-        Console.WriteLine(String.Join(vbTab, names))
-        PrintRow(obj, names)
+        List(server.InitObject(type, , "ID=" & CStr(obj.Field("ID"))))
         Return 0
     End Function
 
