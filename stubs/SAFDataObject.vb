@@ -30,9 +30,7 @@ Public Class SAFField
 
     Public Property Attributes(ByVal index As ISAFFieldAttributeEnum) As Object Implements ISAFField.Attributes
         Get
-            Dim v As Object = Nothing
-            mAttributes.TryGetValue(index, v)
-            Return v
+            Return mAttributes.GetValueOrDefault(index)
         End Get
         Set(ByVal value As Object)
             mAttributes(index) = value
@@ -416,9 +414,7 @@ Public Class SAFDataObject
 
     Public Property Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
-            Dim v As Object = Nothing
-            mAttributes.TryGetValue(index, v)
-            Return v
+            Return mAttributes.GetValueOrDefault(index)
         End Get
         Set(ByVal value As Object)
             mAttributes(index) = value

@@ -194,9 +194,7 @@ Public Class SAFConnect
 
     Public Property Attributes(ByVal index As ISAFConnectAttributeEnum) As Object Implements ISAFConnect.Attributes
         Get
-            Dim v As Object = Nothing
-            mAttributes.TryGetValue(index, v)
-            Return v
+            Return mAttributes.GetValueOrDefault(index)
         End Get
         Set(ByVal value As Object)
             mAttributes(index) = value
