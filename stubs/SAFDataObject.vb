@@ -340,7 +340,7 @@ Public Class SAFDataObject
             If mIsNew Then
                 Dim sql As String = If(names.Count = 0, "INSERT INTO " & Table & " DEFAULT VALUES",
                     "INSERT INTO " & Table & " (" & String.Join(", ", names) & ") VALUES (" & String.Join(", ", names.Select(Function(n, i) "@p" & i)) & ")")
-                mConnect.Command(sql, values.ToArray()).ExecuteNonQuery()
+                mConnect.Run(sql, values.ToArray())
                 id = mConnect.Scalar("SELECT last_insert_rowid()")
                 mRows.Add(Nothing)
                 mPos = mRows.Count - 1
@@ -348,7 +348,7 @@ Public Class SAFDataObject
                 id = mRows(mPos)("ID")
                 If names.Count > 0 Then
                     values.Add(id)
-                    mConnect.Command("UPDATE " & Table & " SET " & String.Join(", ", names.Select(Function(n, i) n & "=@p" & i)) & " WHERE ID=@p" & names.Count, values.ToArray()).ExecuteNonQuery()
+                    mConnect.Run("UPDATE " & Table & " SET " & String.Join(", ", names.Select(Function(n, i) n & "=@p" & i)) & " WHERE ID=@p" & names.Count, values.ToArray())
                 End If
             End If
             mRows(mPos) = Load(Global.SAFConnect.ToSQLite(mQuery) & " WHERE ID=@p0", id)(0)
@@ -362,7 +362,7 @@ Public Class SAFDataObject
 
     Public Function Delete() As Boolean Implements ISAFObject.Delete
         If Not OnRow OrElse mIsNew Then Return False
-        mConnect.Command("DELETE FROM " & Table & " WHERE ID=@p0", mRows(mPos)("ID")).ExecuteNonQuery()
+        mConnect.Run("DELETE FROM " & Table & " WHERE ID=@p0", mRows(mPos)("ID"))
         mRows.RemoveAt(mPos)
         Stand(mPos)
         Return True

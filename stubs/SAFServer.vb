@@ -159,10 +159,15 @@ Public Class SAFConnect
         Return New SAFDataObject()
     End Function
 
-    Public Function ExecuteSQL(ByVal sql As String, Optional ByVal options As SQLExecuteEnum = 0) As Object Implements ISAFConnect.ExecuteSQL
-        Using cmd As SqliteCommand = Command(ToSQLite(sql))
+    ''' <summary>Runs a statement with its values as parameters; returns the rows it touched.</summary>
+    Friend Function Run(ByVal sql As String, ParamArray values() As Object) As Integer
+        Using cmd As SqliteCommand = Command(sql, values)
             Return cmd.ExecuteNonQuery()
         End Using
+    End Function
+
+    Public Function ExecuteSQL(ByVal sql As String, Optional ByVal options As SQLExecuteEnum = 0) As Object Implements ISAFConnect.ExecuteSQL
+        Return Run(ToSQLite(sql))
     End Function
 
     ''' <summary>Table SAFUserOption: the user's row, else user 0's, else the default.</summary>
