@@ -476,6 +476,7 @@ ToFree:
 		If SBeg > 0 Then NewS = Left(NewS, SBeg - 1) & Replace(Mid(NewS, SBeg), VB6Helper.VB6Helper.Vb6Format(0, "."), ".")
 
 		'Select formula - code.date.01.26.2005
+		Pos = 0
 		SBeg = InStr(1, NewS, "V(")
 		Do Until SBeg = 0 Or Pos = 10
 			PosEnd = InStr(SBeg, NewS, ")")

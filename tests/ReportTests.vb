@@ -159,6 +159,14 @@ Public Class ReportTests
         host.Add("GDContractRow", "IDGDContract", NewContract(host, NewCompany(host, article, 10)), "IDGRArticle", article, "Quantity", 1, "IDQuantityFormula", formula)
         Dim id As Integer
         Assert.Equal("Mes_ReportError", CStr(ParamsValue(January(host, id), "ErrDescription")))
+
+        ' A formula of ten or more characters with an empty V() must not hang the report.
+        Dim stored As ISAFObject = host.Open("GRContractFormula", "ID=" & formula)
+        stored.Field("Formula") = "V()+123456789"
+        Assert.True(stored.Update())
+        Dim run As Task(Of ISAFParams) = Task.Run(Function() January(host, id))
+        Assert.True(run.Wait(TimeSpan.FromSeconds(30)), "MakeReport hangs")
+        Assert.Equal("Mes_ReportError", CStr(ParamsValue(run.Result, "ErrDescription")))
     End Sub
 
     <Fact>
