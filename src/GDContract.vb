@@ -37,6 +37,7 @@ Public Class GDContract
         mData.Field("TS") = Now
         If CStr(mData.Field("DocGUID")) = "" Then mData.Field("DocGUID") = Guid.NewGuid().ToString()
         ISAFObject_Update = mData.Update()
+        If Not ISAFObject_Update Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_ErrDescription)
     End Function
 
 #End Region

@@ -185,6 +185,7 @@ Public Class GDContractDevice
 
     Private Function [Update]() As Boolean Implements ISAFObject.Update
         [Update] = mData.Update()
+        If Not [Update] Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.sabValidMessage)
     End Function
 
     Private Function CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate
@@ -345,8 +346,8 @@ Public Class GDContractDevice
     Private ReadOnly Property [IsValid]() As Boolean Implements ISAFObject.IsValid
         Get
             [IsValid] = mData.IsValid
-            ' mErrorDescription is written only when validation fails, so after a later success
-            ' sabValidMessage still returns the last failure text.
+            ' mErrorDescription is written only when validation or Update fails, so after a later
+            ' success sabValidMessage still returns the last failure text.
             If Not [IsValid] Then
                 mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.sabValidMessage)
             Else

@@ -185,7 +185,8 @@ End Function
         Return mData.AddNew
     End Function
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
-        Return mData.Update
+        ISAFObject_Update = mData.Update
+        If Not ISAFObject_Update Then mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFR_omErrorDescription)
     End Function
     Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate
         Return mData.CancelUpdate

@@ -720,6 +720,7 @@ Imports Mellaria.SAF.ServFunctions
     '---------------------------------------------------------
     Private Function Update() As Boolean Implements ISAFObject.Update
         Update = mData.Update()
+        If Not Update Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrDesc)
     End Function
 
     '---------------------------------------------------------

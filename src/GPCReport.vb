@@ -843,6 +843,7 @@ ExFunc:
 	Private Function SAFObject_Update() As Boolean Implements SAFTypeLibNET.ISAFObject.Update
 		CheckIDFields(mData)
 		SAFObject_Update = mData.Update
+		If Not SAFObject_Update AndAlso SAFObject_IsValid Then mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sofAttrErrDescription)
 	End Function
 
 	Private Function SAFObject_CancelUpdate() As Boolean Implements SAFTypeLibNET.ISAFObject.CancelUpdate

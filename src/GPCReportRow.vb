@@ -826,6 +826,7 @@ Public Class GPCReportRow
         Dim lUpdate As Boolean
         'NO Override
         lUpdate = mData.Update()
+        If Not lUpdate Then mErrorDescription = CType(mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription),String)
         
         
         

@@ -205,6 +205,7 @@ Public Class GRContractFormula
         mData.Let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
 
         Update = mData.Update()
+        If Not Update Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
 
     End Function
 
@@ -461,8 +462,8 @@ Public Class GRContractFormula
                     Attributes = lRO
                 Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
 
-                    ' mErrorDescription is never assigned in this class, so this always returns
-                    ' "".
+                    ' mErrorDescription is assigned only by a failed Update, so otherwise this
+                    ' returns "".
                     Attributes = mErrorDescription
 
                 ' Callers are told that records may not be deleted. The Delete method in this

@@ -252,6 +252,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
 
         Dim lRetVal As Boolean
         lRetVal = mData.Update()
+        If Not lRetVal AndAlso IsValid Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.isafErrorDescription)
         Return lRetVal
     End Function
     Private Function ISAFObject_CancelUpdate() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.CancelUpdate
@@ -440,8 +441,8 @@ Imports Mellaria.SAF.SAFParamsTypeLib
                     Depends(3, 2) = False
                     Return Depends
 
-                ' This returns the text set by IsValid in this class, not the engine's own
-                ' attribute.
+                ' This returns the text set by IsValid or a failed Update in this class, not the
+                ' engine's own attribute.
                 Case ISAFObjectAttributeEnum.isafErrorDescription
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.isafMustExecute

@@ -285,6 +285,7 @@ Public Class GRObjectCatRecord
             Implements ISAFObject.Update
     
         ISAFObject_Update = mData.Update()
+        If Not ISAFObject_Update Then mErrorDescription = mData.Attributes(SAFObjectErrorDescription)
         
     End Function
     
@@ -530,7 +531,7 @@ Public Class GRObjectCatRecord
             
                 ' The error attributes are read as one combined request and kept, so
                 ' Item(SAFObjectErrorDescription) can return them after this check. The text is
-                ' replaced only on the next failed check and is never cleared on success.
+                ' replaced only on the next failed check or Update and is never cleared on success.
                 mErrorDescription = mData.Attributes( _
                     SAFObjectErrorDescription + _
                     SAFObjectErrorSource + _

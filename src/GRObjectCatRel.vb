@@ -224,6 +224,7 @@ Public Class GRObjectCatRel
         Dim ret As Boolean
         'Call default
         ret = mData.Update
+        If Not ret Then mErrorDescription = CStr(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saErrorDescription))
         ' A failed Update returns False in the same way.
         If Not ret Then Exit Function
         ISAFObject_Update = ret
@@ -402,7 +403,8 @@ Public Class GRObjectCatRel
 
                     Return prms
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.saErrorDescription
-                    ' This returns this object's stored text, not mData's.
+                    ' This returns this object's stored text (from a failed IsValid or Update),
+                    ' not mData's.
                     Return mErrorDescription
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.saOptimisticLocking
                     ' Optimistic locking and validatable are always reported False, whatever mData

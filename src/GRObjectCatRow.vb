@@ -50,7 +50,8 @@ Public Class GRObjectCatRow
         mData.Field("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)    'Reset the modified bit
         ' The modified bit is already cleared when the record is written, so the saved row never
         ' carries it.
-        Return mData.Update
+        Update = mData.Update
+        If Not Update Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.isafFIELD_DETAILED_ERROR)
     End Function
 
 #End Region

@@ -52,6 +52,31 @@ Public Class RegisterTests
         Assert.Equal(1, row.Field("SYS_FLAGS"))
     End Sub
 
+    ''' <summary>A write the database refuses leaves its message in the object's error description.</summary>
+    <Theory>
+    <InlineData("GDContract")>
+    <InlineData("GDContractDevice")>
+    <InlineData("GDContractRecord")>
+    <InlineData("GDContractRow")>
+    <InlineData("GPCReport", "BeginPeriod", "2026-01-01", "EndPeriod", "2026-01-31")>
+    <InlineData("GPCReportRow")>
+    <InlineData("GRContractFormula")>
+    <InlineData("GRObjectCat", "Code", "C")>
+    <InlineData("GRObjectCatRecord")>
+    <InlineData("GRObjectCatRel")>
+    <InlineData("GRObjectCatRow")>
+    Public Sub AWriteTheDatabaseRefusesReportsItsMessage(ByVal type As String, ParamArray fields() As String)
+        Dim host As New Host()
+        host.Connect.ExecuteSQL("CREATE TRIGGER Refuse BEFORE INSERT ON " & type & " BEGIN SELECT RAISE(ABORT, 'refused'); END")
+        Dim obj As ISAFObject = host.Open(type, "0=1")
+        obj.AddNew()
+        For i As Integer = 0 To fields.Length - 1 Step 2
+            obj.Field(fields(i)) = fields(i + 1)
+        Next
+        Assert.False(obj.Update())
+        Assert.Contains("refused", CStr(obj.Attributes(ISAFObjectAttributeEnum.isafErrorDescription)))
+    End Sub
+
     ''' <summary>AfterUpdate with an ID fills AmountRef in the reference currency; without one it recalculates nothing.</summary>
     <Theory>
     <InlineData("GRObjectCatRow")>
