@@ -423,13 +423,14 @@ ToFree:
 		If NewID <> 0 Then
 			mSAFConnect.ExecuteSQL("DELETE FROM GPCReport WHERE ID=" & NewID, SAFTypeLibNET.SQLExecuteEnum.sofSQLExecuteNoRecords)
 		End If
+		If MsgErr = "" And Not Ok Then MsgErr = mSAFConnect.Parent.Translate("Mes_ReportError", SAFTypeLibNET.SAFLanguageEnum.saflngENG, SAFTypeLibNET.SAFLanguageEnum.saflngBUL)
 		If Not CallBack Is Nothing Then
 			CallBack.Notify(1001, SAFTypeLibNET.enuSAFNotifies.sofNotifyProgressEnd, "", Nothing)
-			If Not Ok Then CallBack.MsgBox(1001, mSAFConnect.Parent.Translate("Mes_ReportError", SAFTypeLibNET.SAFLanguageEnum.saflngENG, SAFTypeLibNET.SAFLanguageEnum.saflngBUL), SAFTypeLibNET.SAFMsgBoxStyle.sofMsgBoxExclamation, "", "", 0)
+			If MsgErr <> "" Then CallBack.MsgBox(1001, MsgErr, SAFTypeLibNET.SAFMsgBoxStyle.sofMsgBoxExclamation, "", "", 0)
 			CallBack.Notify(1001, SAFTypeLibNET.enuSAFNotifies.sofNotifyPacketEnd, "", Nothing)
 			Exit Function
 		End If
-		If Not Ok Then ParamsValue(pParams, "ErrDescription") = mSAFConnect.Parent.Translate("Mes_ReportError", SAFTypeLibNET.SAFLanguageEnum.saflngENG, SAFTypeLibNET.SAFLanguageEnum.saflngBUL)
+		If MsgErr <> "" Then ParamsValue(pParams, "ErrDescription") = MsgErr
 
 	End Function
 

@@ -126,16 +126,16 @@ Public Class ReportTests
         Assert.Equal({2.0, 2.5, 5}, Line(host, report, row))
 
         host.Add("GDContractRow", "IDGDContract", NewContract(host, company, "IDGRCurrency", 3), "IDGRArticle", article, "Quantity", 2)
-        Assert.Equal("Mes_ReportError", CStr(ParamsValue(January(host, report), "ErrDescription")))
+        Assert.Equal("Err_CurRateMissing", CStr(ParamsValue(January(host, report), "ErrDescription")))
     End Sub
 
     <Fact>
-    Public Sub AReportThatMatchesNoContractWritesNothingWithoutAnError()
+    Public Sub AReportThatMatchesNoContractWritesNothingAndSaysErrNoContract()
         Dim host As New Host()
         Dim report As Integer
         Dim params As ISAFParams = January(host, report, "GDContractIDs", "999")
         Assert.Null(ParamsValue(params, "ReturnID"))
-        Assert.Null(ParamsValue(params, "ErrDescription"))
+        Assert.Equal("Err_NoContract", CStr(ParamsValue(params, "ErrDescription")))
         Assert.Equal(0, host.Scalar("SELECT COUNT(*) AS V FROM GPCReportRow"))
     End Sub
 
