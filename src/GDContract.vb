@@ -301,8 +301,9 @@ Public Class GDContract
 
 		' Yes: existing invoices are reused and their rows rebuilt. No then Yes: a new invoice is
 		' always created. No then No: contracts with any document in the period are skipped.
-		' Cancel: the run stops. Mid(..., 3) drops the leading ", ".
-		If sContractText <> "" Then
+		' Cancel: the run stops. Without a callback nothing is asked and existing invoices are
+		' reused. Mid(..., 3) drops the leading ", ".
+		If sContractText <> "" And Not cCallBack Is Nothing Then
 			eAnswer = cCallBack.MsgBox(1001, mSAFConnect.Parent.Translate("Err_ExistsSDInvoice") & ":" & vbCrLf & Mid(sContractText, 3) & vbCrLf & vbCrLf & mSAFConnect.Parent.Translate("Mes_RecreateExisting"), vbYesNoCancel Or vbQuestion)
 			If eAnswer = vbCancel Then
 				bIsCancel = True
@@ -734,7 +735,7 @@ Public Class GDContract
 					mSAFConnect.WriteLog(LogActionEnum.ldUpdated, "SDInvoice", iSDInvoiceID, "SDInvoice Created/Updated (from: GDContract " & oCont.Field("ContractNo") & ")", row.Field("SourceDocNo"), CInt(CDate(row.Field("DocDate")).ToOADate()))
 				End If
 
-				ParamsValue(pParams, "TargetID", i) = row.Field("ID")
+				ParamsValue(pParams, "TargetID", ParamsCount(pParams, "TargetID") + 1) = row.Field("ID")
 
 			End If
 
