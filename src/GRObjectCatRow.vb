@@ -262,7 +262,7 @@ Public Class GRObjectCatRow
             .FType = SAFDataType.saftINTEGER
             .Attributes(ISAFFieldAttributeEnum.isafQUnique) = True
             .Attributes(ISAFFieldAttributeEnum.isafMandatory) = True
-            .IndexType = IndexTypeEnum.indexTypeIntUnique
+            .IndexType = IndexTypeEnum.SAFNormalIndex
         End With
         mFields.Add(mField)
 

@@ -126,7 +126,6 @@ Namespace Mellaria.SAF.SAFTypeLibNET
         ascIndex
         cndxIndex
         indexTypeIntClustered
-        indexTypeIntUnique
         indexTypeTextUnique
         itDuplicated
         itPrimary
