@@ -44,7 +44,7 @@ Namespace Mellaria.SAF.ServFunctions
 
         ''' <summary>The literal 'yyyy-MM-ddTHH:mm:ss', the time 00:00:00 unless withTime.</summary>
         Public Function SQLDate(ByVal value As Date, Optional ByVal withTime As Boolean = False, Optional ByVal flag As Boolean = False) As String
-            Return "'" & If(withTime, value, value.Date).ToString("yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture) & "'"
+            Return "'" & If(withTime, value, value.Date).ToString(SAFConnect.DateTextFormat, CultureInfo.InvariantCulture) & "'"
         End Function
 
         Public Function SQLDouble(ByVal value As Double) As String
