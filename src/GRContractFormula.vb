@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Runtime.InteropServices
 Imports Mellaria.SAF.SAFTypeLibNET
 Imports Mellaria.SAF.SAFParamsTypeLib
-Imports Mellaria.SAF.SAFVB6Helper
+Imports Mellaria.SAF.VB6Helper
 Imports Mellaria.SAF.ServFunctions
 
 <ComVisible(True), ProgId("GRContractFormula_NET.GRContractFormula"), ComDefaultInterface(GetType(ISAFObject)), ClassInterface(ClassInterfaceType.None)> _
