@@ -393,7 +393,7 @@ Public Class GDContract
 					' Long text columns are cast to nvarchar(2000) because the summarized insert
 					' also groups by these expressions, and SQL Server cannot group by text or
 					' ntext.
-					If oCDevice.Fields(Trim(SDTransfers(i))).FType = SAFDataType.adLongVarChar Then
+					If oCDevice.Fields(Trim(SDTransfers(i))).FType = SAFDataType.SAFText Then
 						sRowFields = sRowFields & ", cast(CR." & Trim(SDTransfers(i)) & " as nvarchar(2000))"
 					Else
 						sRowFields = sRowFields & ", CR." & Trim(SDTransfers(i))
@@ -886,7 +886,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "ID"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Key) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.IndexType = IndexTypeEnum.itPrimary
@@ -896,7 +896,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "SYS_FLAGS"
-			.FType = 3
+			.FType = SAFDataType.SAFFlags
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 		End With
 		oFields.Add(oField)
@@ -904,7 +904,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "TYPE"
-			.FType = 10
+			.FType = SAFDataType.SAFString
 			.Size = 127
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Localized) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_ReadOnly) = True
@@ -914,7 +914,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "TS"
-			.FType = 8
+			.FType = SAFDataType.SAFDateTime
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 		End With
 		oFields.Add(oField)
@@ -922,7 +922,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "REFERENCENO"
-			.FType = 10
+			.FType = SAFDataType.SAFString
 			.Size = 127
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Localized) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_ReadOnly) = True
@@ -932,7 +932,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "PAYERNAME"
-			.FType = 10
+			.FType = SAFDataType.SAFString
 			.Size = 127
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Localized) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_ReadOnly) = True
@@ -942,7 +942,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "ENDDATE"
-			.FType = 8
+			.FType = SAFDataType.SAFDateTime
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_ReadOnly) = True
 		End With
 		oFields.Add(oField)
@@ -950,7 +950,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "DOCGUID"
-			.FType = 15
+			.FType = SAFDataType.SAFGuid
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 		End With
 		oFields.Add(oField)
@@ -958,7 +958,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "DOCDATE"
-			.FType = 8
+			.FType = SAFDataType.SAFDateTime
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_ReadOnly) = True
 		End With
 		oFields.Add(oField)
@@ -966,7 +966,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "CONTRACTTEXT"
-			.FType = 12
+			.FType = SAFDataType.SAFText
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_ReadOnly) = True
 		End With
 		oFields.Add(oField)
@@ -974,7 +974,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "CONTRACTNO"
-			.FType = 10
+			.FType = SAFDataType.SAFString
 			.Size = 127
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Localized) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_ReadOnly) = True
@@ -984,7 +984,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "CONTRACTFILE"
-			.FType = 10
+			.FType = SAFDataType.SAFString
 			.Size = 255
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_ReadOnly) = True
 		End With
@@ -993,7 +993,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "BEGINDATE"
-			.FType = 8
+			.FType = SAFDataType.SAFDateTime
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_ReadOnly) = True
 		End With
 		oFields.Add(oField)
@@ -1001,7 +1001,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGAREGISTER1"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1010,7 +1010,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGAREGISTER2"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1019,7 +1019,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGAREGISTER3"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1028,7 +1028,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGAREGISTER4"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1037,7 +1037,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGAREGISTER5"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1046,7 +1046,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGBREGISTER1"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1055,7 +1055,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGBREGISTER2"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1064,7 +1064,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGBREGISTER3"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1073,7 +1073,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGBREGISTER4"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1082,7 +1082,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGBREGISTER5"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1091,7 +1091,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGRTERMPAYMENT"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1100,7 +1100,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGRTERMDELIVERY"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1109,7 +1109,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGRDOCSERIES"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 			.IndexType = IndexTypeEnum.itDuplicated
@@ -1119,7 +1119,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDSAFUSER"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1128,7 +1128,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGRCOMPCONTPERSON"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1137,7 +1137,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGRPRICELIST"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1146,7 +1146,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGRCURRENCY"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1155,7 +1155,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDEREMPLOYEE"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1164,7 +1164,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDWORKER"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1173,7 +1173,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGRCOMPANY"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 			.IndexType = IndexTypeEnum.itDuplicated
@@ -1183,7 +1183,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDOWNER"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 			.IndexType = IndexTypeEnum.itDuplicated
@@ -1193,7 +1193,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDPARTNER"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 			.IndexType = IndexTypeEnum.itDuplicated
@@ -1203,7 +1203,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGRTAX"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1212,7 +1212,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDDRSTORE"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1221,7 +1221,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDBRACCOUNT"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 			.IndexType = IndexTypeEnum.itDuplicated
@@ -1231,7 +1231,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGRARTICLE"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 			.IndexType = IndexTypeEnum.itDuplicated
@@ -1241,7 +1241,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGRPROJECT"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 			.IndexType = IndexTypeEnum.itDuplicated
@@ -1251,7 +1251,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGRDEPARTMENT"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 			.IndexType = IndexTypeEnum.itDuplicated
@@ -1261,7 +1261,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDGROBJECTCAT"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 			.IndexType = IndexTypeEnum.itDuplicated
@@ -1271,7 +1271,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "IDSAFFILE"
-			.FType = 4
+			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
 		End With
@@ -1282,7 +1282,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "SAFBTRANSACTION"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "SAFBTRANSACTION"
 			.LinkAttributes = 8192
 			.LinkQuery = "IDGDCONTRACT=<?>"
@@ -1296,7 +1296,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GDCONTRACTROW"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GDCONTRACTROW"
 			.LinkAttributes = 8195
 			.LinkQuery = "IDGDCONTRACT=<?>"
@@ -1310,7 +1310,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GDCONTRACTPERIOD"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GDCONTRACTPERIOD"
 			.LinkAttributes = 8193
 			.LinkQuery = "IDGDCONTRACT=<?>"
@@ -1324,7 +1324,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GAREGISTER1"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GAREGISTER1"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1338,7 +1338,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GAREGISTER2"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GAREGISTER2"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1352,7 +1352,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GAREGISTER3"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GAREGISTER3"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1366,7 +1366,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GAREGISTER4"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GAREGISTER4"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1380,7 +1380,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GAREGISTER5"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GAREGISTER5"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1394,7 +1394,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GBREGISTER1"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GBREGISTER1"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1408,7 +1408,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GBREGISTER2"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GBREGISTER2"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1422,7 +1422,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GBREGISTER3"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GBREGISTER3"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1436,7 +1436,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GBREGISTER4"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GBREGISTER4"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1450,7 +1450,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GBREGISTER5"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GBREGISTER5"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1464,7 +1464,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GRTERMPAYMENT"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GRTERMPAYMENT"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1478,7 +1478,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GRTERMDELIVERY"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GRTERMDELIVERY"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1492,7 +1492,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GRDOCSERIES"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GRDOCSERIES"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1506,7 +1506,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "SAFUSER"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "SAFUSER"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1520,7 +1520,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GRCOMPCONTPERSON"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GRCOMPCONTPERSON"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1534,7 +1534,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GRPRICELIST"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GRPRICELIST"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1548,7 +1548,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GRCURRENCY"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GRCURRENCY"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1562,7 +1562,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "EREMPLOYEE"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "EREMPLOYEE"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1576,7 +1576,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "WORKER"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "EREMPLOYEE"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1590,7 +1590,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GRCOMPANY"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GRCOMPANY"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1604,7 +1604,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "OWNER"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GRCOMPANY"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1618,7 +1618,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "PARTNER"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GRCOMPANY"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1632,7 +1632,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GRTAX"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GRTAX"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1646,7 +1646,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "DRSTORE"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "DRSTORE"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1660,7 +1660,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "BRACCOUNT"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "BRACCOUNT"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1674,7 +1674,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GRARTICLE"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GRARTICLE"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1688,7 +1688,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GRPROJECT"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GRPROJECT"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1702,7 +1702,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GRDEPARTMENT"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GRDEPARTMENT"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1716,7 +1716,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GDOCUMENT"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GDOCUMENT"
 			.LinkAttributes = 8192
 			.LinkQuery = "IDGDCONTRACT=<?>"
@@ -1730,7 +1730,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GROBJECTCAT"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GROBJECTCAT"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"
@@ -1744,7 +1744,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "GDCONTRACTDEVICE"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "GDCONTRACTDEVICE"
 			.LinkAttributes = 8195
 			.LinkQuery = "IDGDCONTRACT=<?>"
@@ -1758,7 +1758,7 @@ CleanUp:
 		oField = oFields.newField()
 		With oField
 			.Name = "SAFFILE"
-			.FType = 1000
+			.FType = SAFDataType.SAFLink
 			.LinkObject = "SAFFILE"
 			.LinkAttributes = 16384
 			.LinkQuery = "ID=<?>"

@@ -33,7 +33,7 @@ Public Class GDContractDevice
             lField = .newField
             With lField
                 .Name = "ID"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.dtInteger
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.sadsaIsID) = True
                 .Attributes(ISAFFieldAttributeEnum.sadsaReadOnly) = True
                 .IndexType = Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum.ascIndex
@@ -42,28 +42,28 @@ Public Class GDContractDevice
             lField = .newField
             With lField
                 .Name = "SYS_FLAGS"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.dtBinary
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFFlags
                 .Attributes(ISAFFieldAttributeEnum.sadsaReadOnly) = True
             End With
             .Add(lField)
             lField = .newField
             With lField
                 .Name = "RATIO"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.dtDouble
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFFloat
                 .Attributes(ISAFFieldAttributeEnum.sadsaIsRequired) = True
             End With
             .Add(lField)
             lField = .newField
             With lField
                 .Name = "ENDDATE"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.dtDateTime
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFDateTime
                 .Attributes(ISAFFieldAttributeEnum.sadsaIsRequired) = True
             End With
             .Add(lField)
             lField = .newField
             With lField
                 .Name = "DEVICENO"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.dtString
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFString
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sadsaCanBeNull) = True
                 .Attributes(ISAFFieldAttributeEnum.sadsaIsRequired) = True
@@ -72,7 +72,7 @@ Public Class GDContractDevice
             lField = .newField
             With lField
                 .Name = "DEVICEDATA"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.dtString
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFString
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.sadsaCanBeNull) = True
                 .Attributes(ISAFFieldAttributeEnum.sadsaIsRequired) = True
@@ -81,14 +81,14 @@ Public Class GDContractDevice
             lField = .newField
             With lField
                 .Name = "BEGINNUM"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.dtDouble
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFFloat
                 .Attributes(ISAFFieldAttributeEnum.sadsaIsRequired) = True
             End With
             .Add(lField)
             lField = .newField
             With lField
                 .Name = "BEGINDATE"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.dtDateTime
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFDateTime
                 .Attributes(ISAFFieldAttributeEnum.sadsaIsRequired) = True
             End With
             .Add(lField)
@@ -98,7 +98,7 @@ Public Class GDContractDevice
                 ' returned for sabDefaultIndex refer to them, so renaming a field here means
                 ' renaming it there too.
                 .Name = "IDGDCONTRACT"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.dtInteger
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.sadsaReadOnly) = True
                 .Attributes(ISAFFieldAttributeEnum.sadsaIsMandatory) = True
                 .IndexType = Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum.cndxIndex
@@ -107,7 +107,7 @@ Public Class GDContractDevice
             lField = .newField
             With lField
                 .Name = "IDGRDEVICETYPE"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.dtInteger
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.sadsaReadOnly) = True
                 .Attributes(ISAFFieldAttributeEnum.sadsaIsMandatory) = True
                 .IndexType = Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum.cndxIndex
@@ -116,7 +116,7 @@ Public Class GDContractDevice
             lField = .newField
             With lField
                 .Name = "GDCONTRACTRECORD"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.dtObject
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFLink
                 ' This is a child list. It links the GDCONTRACTRECORD rows whose
                 ' IDGDCONTRACTDEVICE equals this record's ID. The "<?>" in LinkQuery stands for
                 ' the value taken from LinkProperty.
@@ -134,7 +134,7 @@ Public Class GDContractDevice
                 ' This is a master link. It links the GDCONTRACT whose ID equals this record's
                 ' IDGDCONTRACT.
                 .Name = "GDCONTRACT"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.dtObject
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFLink
                 .LinkObject = "GDCONTRACT"
                 .LinkAttributes = Mellaria.SAF.SAFTypeLibNET.LinkAttributeEnum.dlaMasterLink
                 .LinkQuery = "ID=<?>"
@@ -149,7 +149,7 @@ Public Class GDContractDevice
                 ' This is a master link. It links the GRDEVICETYPE whose ID equals this record's
                 ' IDGRDEVICETYPE.
                 .Name = "GRDEVICETYPE"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.dtObject
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFLink
                 .LinkObject = "GRDEVICETYPE"
                 .LinkAttributes = Mellaria.SAF.SAFTypeLibNET.LinkAttributeEnum.dlaMasterLink
                 .LinkQuery = "ID=<?>"

@@ -58,7 +58,7 @@ End Function
                 ' ID is mandatory, read-only and uniquely indexed, matching the primary key
                 ' declared in Attributes.
                 .Name = "ID"
-                .FType = SAFDataType.SAFR_dtInteger4
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdReadOnly) = True
                 .IndexType = IndexTypeEnum.SAFR_itUnique
@@ -67,56 +67,56 @@ End Function
             field = .newField
             With field
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.SAFR_dtFlags
+                .FType = SAFDataType.SAFFlags
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdReadOnly) = True
             End With
             .Add(field)
             field = .newField
             With field
                 .Name = "RECORDDATE"
-                .FType = SAFDataType.SAFR_dtDate
+                .FType = SAFDataType.SAFDateTime
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdGettable) = True
             End With
             .Add(field)
             field = .newField
             With field
                 .Name = "QUANTITY"
-                .FType = SAFDataType.SAFR_dtMoney
+                .FType = SAFDataType.SAFFloat
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdGettable) = True
             End With
             .Add(field)
             field = .newField
             With field
                 .Name = "ENDNUM"
-                .FType = SAFDataType.SAFR_dtMoney
+                .FType = SAFDataType.SAFFloat
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdGettable) = True
             End With
             .Add(field)
             field = .newField
             With field
                 .Name = "DESCRIPTION"
-                .FType = SAFDataType.SAFR_dtString
+                .FType = SAFDataType.SAFString
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdGettable) = True
             End With
             .Add(field)
             field = .newField
             With field
                 .Name = "BEGINNUM"
-                .FType = SAFDataType.SAFR_dtMoney
+                .FType = SAFDataType.SAFFloat
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdGettable) = True
             End With
             .Add(field)
             field = .newField
             With field
                 .Name = "AMOUNTREF"
-                .FType = SAFDataType.SAFR_dtNumeric
+                .FType = SAFDataType.SAFFloat
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdGettable) = True
             End With
             .Add(field)
             field = .newField
             With field
                 .Name = "AMOUNT"
-                .FType = SAFDataType.SAFR_dtNumeric
+                .FType = SAFDataType.SAFFloat
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdGettable) = True
             End With
             .Add(field)
@@ -125,7 +125,7 @@ End Function
                 ' The two stored foreign-key IDs are read-only here. Their values feed the virtual
                 ' links defined below.
                 .Name = "IDGDCONTRACTDEVICE"
-                .FType = SAFDataType.SAFR_dtInteger4
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdReadOnly) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdStored) = True
                 .IndexType = IndexTypeEnum.SAFR_itNonUnique
@@ -134,7 +134,7 @@ End Function
             field = .newField
             With field
                 .Name = "IDGDCONTRACT"
-                .FType = SAFDataType.SAFR_dtInteger4
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdReadOnly) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdStored) = True
                 .IndexType = IndexTypeEnum.SAFR_itNonUnique
@@ -145,7 +145,7 @@ End Function
                 ' This link is virtual. The record is looked up by substituting the
                 ' IDGDCONTRACTDEVICE value into "ID=<?>", so 7 gives "ID=7".
                 .Name = "GDCONTRACTDEVICE"
-                .FType = SAFDataType.SAFR_dtObject
+                .FType = SAFDataType.SAFLink
                 .LinkObject = "GDCONTRACTDEVICE"
                 .LinkAttributes = LinkAttributeEnum.SAFR_lnVirtual
                 .LinkQuery = "ID=<?>"
@@ -159,7 +159,7 @@ End Function
             With field
                 ' This link works the same way, resolved through IDGDCONTRACT.
                 .Name = "GDCONTRACT"
-                .FType = SAFDataType.SAFR_dtObject
+                .FType = SAFDataType.SAFLink
                 .LinkObject = "GDCONTRACT"
                 .LinkAttributes = LinkAttributeEnum.SAFR_lnVirtual
                 .LinkQuery = "ID=<?>"

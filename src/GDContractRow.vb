@@ -52,7 +52,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "ID"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFAutoInc) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .IndexType = IndexTypeEnum.SAFPrimary
@@ -62,7 +62,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.SAFBitFields
+                .FType = SAFDataType.SAFFlags
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
             End With
             .Add(lNewField)
@@ -71,7 +71,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "TYPE"
-                .FType = SAFDataType.SAFChar
+                .FType = SAFDataType.SAFString
                 .Size = 1
                 .Attributes(ISAFFieldAttributeEnum.SAFReadOnly) = True
             End With
@@ -80,7 +80,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "SORTNO"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFReadOnly) = True
             End With
             .Add(lNewField)
@@ -88,7 +88,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "QUANTITY"
-                .FType = SAFDataType.SAFMoney
+                .FType = SAFDataType.SAFFloat
                 .Attributes(ISAFFieldAttributeEnum.SAFReadOnly) = True
             End With
             .Add(lNewField)
@@ -96,7 +96,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "NAME"
-                .FType = SAFDataType.SAFChar
+                .FType = SAFDataType.SAFString
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFReadOnly) = True
@@ -138,7 +138,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "ALTQUANTITY"
-                .FType = SAFDataType.SAFMoney
+                .FType = SAFDataType.SAFFloat
                 .Attributes(ISAFFieldAttributeEnum.SAFReadOnly) = True
             End With
             .Add(lNewField)
@@ -147,7 +147,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGDCONTRACT"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -156,7 +156,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGAREGISTER1"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -165,7 +165,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGAREGISTER2"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -174,7 +174,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGAREGISTER3"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -183,7 +183,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGAREGISTER4"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -192,7 +192,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGAREGISTER5"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -201,7 +201,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGBREGISTER1"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -210,7 +210,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGBREGISTER2"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -219,7 +219,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGBREGISTER3"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -228,7 +228,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGBREGISTER4"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -237,7 +237,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGBREGISTER5"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -246,7 +246,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGRUNIT"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -255,7 +255,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGRTAX"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -264,7 +264,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDDRSTORE"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -273,7 +273,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDBRACCOUNT"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
                 .IndexType = IndexTypeEnum.SAFSecundary
@@ -283,7 +283,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGRARTICLE"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
                 .IndexType = IndexTypeEnum.SAFSecundary
@@ -293,7 +293,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGRPROJECT"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -302,7 +302,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGRDEPARTMENT"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
                 .IndexType = IndexTypeEnum.SAFSecundary
@@ -312,7 +312,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGROBJECTCATROW"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
                 .IndexType = IndexTypeEnum.SAFSecundary
@@ -322,7 +322,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDAMOUNTFORMULA"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -331,7 +331,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDQUANTITYFORMULA"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -340,7 +340,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGDCONTRACTDEVICE"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
                 .IndexType = IndexTypeEnum.SAFSecundary
@@ -350,7 +350,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDWORKER"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With
@@ -359,7 +359,7 @@ Imports Mellaria.SAF.ServFunctions
             lNewField = .newField()
             With lNewField
                 .Name = "IDGRDEVICETYPE"
-                .FType = SAFDataType.SAFInt
+                .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
             End With

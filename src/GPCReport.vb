@@ -597,7 +597,7 @@ ExFunc:
 			f = .newField
 			With f
 				.Name = "ID"
-				.FType = SAFTypeLibNET.SAFDataType.saftLong
+				.FType = SAFTypeLibNET.SAFDataType.SAFInteger
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldNotNull) = True
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldMandatory) = True
 				.IndexType = SAFTypeLibNET.IndexTypeEnum.sofUniqueIndex
@@ -606,21 +606,21 @@ ExFunc:
 			f = .newField
 			With f
 				.Name = "SYS_FLAGS"
-				.FType = SAFTypeLibNET.SAFDataType.saftShort
+				.FType = SAFTypeLibNET.SAFDataType.SAFInteger
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldMandatory) = True
 			End With
 			.Add(f)
 			f = .newField
 			With f
 				.Name = "GRPROJECTIDS"
-				.FType = SAFTypeLibNET.SAFDataType.saftTextMemo
+				.FType = SAFTypeLibNET.SAFDataType.SAFText
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
 			End With
 			.Add(f)
 			f = .newField
 			With f
 				.Name = "GRPROJECTCTGR"
-				.FType = SAFTypeLibNET.SAFDataType.saftString
+				.FType = SAFTypeLibNET.SAFDataType.SAFString
 				.Size = 127
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldUserDefined) = True
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
@@ -629,21 +629,21 @@ ExFunc:
 			f = .newField
 			With f
 				.Name = "GRPROJECTCATIDS"
-				.FType = SAFTypeLibNET.SAFDataType.saftTextMemo
+				.FType = SAFTypeLibNET.SAFDataType.SAFText
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
 			End With
 			.Add(f)
 			f = .newField
 			With f
 				.Name = "GRDEPARTMENTIDS"
-				.FType = SAFTypeLibNET.SAFDataType.saftTextMemo
+				.FType = SAFTypeLibNET.SAFDataType.SAFText
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
 			End With
 			.Add(f)
 			f = .newField
 			With f
 				.Name = "GRDEPARTMENTCTGR"
-				.FType = SAFTypeLibNET.SAFDataType.saftString
+				.FType = SAFTypeLibNET.SAFDataType.SAFString
 				.Size = 127
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldUserDefined) = True
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
@@ -652,21 +652,21 @@ ExFunc:
 			f = .newField
 			With f
 				.Name = "GRDEPARTMENTCATIDS"
-				.FType = SAFTypeLibNET.SAFDataType.saftTextMemo
+				.FType = SAFTypeLibNET.SAFDataType.SAFText
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
 			End With
 			.Add(f)
 			f = .newField
 			With f
 				.Name = "GRCOMPANYIDS"
-				.FType = SAFTypeLibNET.SAFDataType.saftTextMemo
+				.FType = SAFTypeLibNET.SAFDataType.SAFText
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
 			End With
 			.Add(f)
 			f = .newField
 			With f
 				.Name = "GRCOMPANYCTGR"
-				.FType = SAFTypeLibNET.SAFDataType.saftString
+				.FType = SAFTypeLibNET.SAFDataType.SAFString
 				.Size = 127
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldUserDefined) = True
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
@@ -675,7 +675,7 @@ ExFunc:
 			f = .newField
 			With f
 				.Name = "GRCOMPANYCATIDS"
-				.FType = SAFTypeLibNET.SAFDataType.saftTextMemo
+				.FType = SAFTypeLibNET.SAFDataType.SAFText
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
 			End With
 			.Add(f)
@@ -683,14 +683,14 @@ ExFunc:
 			With f
 				'Information addition..2010.04.20
 				.Name = "GRARTICLEIDS"
-				.FType = SAFTypeLibNET.SAFDataType.saftTextMemo
+				.FType = SAFTypeLibNET.SAFDataType.SAFText
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
 			End With
 			.Add(f)
 			f = .newField
 			With f
 				.Name = "GRARTICLECTGR"
-				.FType = SAFTypeLibNET.SAFDataType.saftString
+				.FType = SAFTypeLibNET.SAFDataType.SAFString
 				.Size = 127
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldUserDefined) = True
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
@@ -699,14 +699,14 @@ ExFunc:
 			f = .newField
 			With f
 				.Name = "GRARTICLECATIDS"
-				.FType = SAFTypeLibNET.SAFDataType.saftTextMemo
+				.FType = SAFTypeLibNET.SAFDataType.SAFText
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
 			End With
 			.Add(f)
 			f = .newField
 			With f
 				.Name = "GDCONTRACTIDS"
-				.FType = SAFTypeLibNET.SAFDataType.saftTextMemo
+				.FType = SAFTypeLibNET.SAFDataType.SAFText
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
 			End With
 			.Add(f)
@@ -714,35 +714,35 @@ ExFunc:
 			With f
 				'Date stop..2005.04.15
 				.Name = "ENDPERIOD"
-				.FType = SAFTypeLibNET.SAFDataType.saftDate
+				.FType = SAFTypeLibNET.SAFDataType.SAFDateTime
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
 			End With
 			.Add(f)
 			f = .newField
 			With f
 				.Name = "DOCDATE"
-				.FType = SAFTypeLibNET.SAFDataType.saftDate
+				.FType = SAFTypeLibNET.SAFDataType.SAFDateTime
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
 			End With
 			.Add(f)
 			f = .newField
 			With f
 				.Name = "DEALDATE"
-				.FType = SAFTypeLibNET.SAFDataType.saftDate
+				.FType = SAFTypeLibNET.SAFDataType.SAFDateTime
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
 			End With
 			.Add(f)
 			f = .newField
 			With f
 				.Name = "BEGINPERIOD"
-				.FType = SAFTypeLibNET.SAFDataType.saftDate
+				.FType = SAFTypeLibNET.SAFDataType.SAFDateTime
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
 			End With
 			.Add(f)
 			f = .newField
 			With f
 				.Name = "IDSAFUSER"
-				.FType = SAFTypeLibNET.SAFDataType.saftLong
+				.FType = SAFTypeLibNET.SAFDataType.SAFInteger
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldMandatory) = True
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldHidden) = True
 			End With
@@ -750,7 +750,7 @@ ExFunc:
 			f = .newField
 			With f
 				.Name = "IDGROBJECTCAT"
-				.FType = SAFTypeLibNET.SAFDataType.saftLong
+				.FType = SAFTypeLibNET.SAFDataType.SAFInteger
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldMandatory) = True
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldHidden) = True
 				.IndexType = SAFTypeLibNET.IndexTypeEnum.sofNonUniqueIndex
@@ -759,7 +759,7 @@ ExFunc:
 			f = .newField
 			With f
 				.Name = "IDSAFShortCut"
-				.FType = SAFTypeLibNET.SAFDataType.saftLong
+				.FType = SAFTypeLibNET.SAFDataType.SAFInteger
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldMandatory) = True
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldHidden) = True
 				.IndexType = SAFTypeLibNET.IndexTypeEnum.sofNonUniqueIndex
@@ -768,7 +768,7 @@ ExFunc:
 			f = .newField
 			With f
 				.Name = "IDSAFForms"
-				.FType = SAFTypeLibNET.SAFDataType.saftLong
+				.FType = SAFTypeLibNET.SAFDataType.SAFInteger
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldMandatory) = True
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldHidden) = True
 				.IndexType = SAFTypeLibNET.IndexTypeEnum.sofNonUniqueIndex
@@ -777,7 +777,7 @@ ExFunc:
 			f = .newField
 			With f
 				.Name = "CurrencyMode"
-				.FType = SAFTypeLibNET.SAFDataType.saftString
+				.FType = SAFTypeLibNET.SAFDataType.SAFString
 				.Size = 10
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldVirtual) = True
 			End With
@@ -785,7 +785,7 @@ ExFunc:
 			f = .newField
 			With f
 				.Name = "GPCREPORTROW"
-				.FType = SAFTypeLibNET.SAFDataType.saftObject
+				.FType = SAFTypeLibNET.SAFDataType.SAFLink
 				.LinkObject = "GPCREPORTROW"
 				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LnkAttr_Virtual Or SAFTypeLibNET.LinkAttributeEnum.LnkAttr_Protected
 				.LinkQuery = "IDGPCREPORT=<?>"
@@ -798,7 +798,7 @@ ExFunc:
 			f = .newField
 			With f
 				.Name = "SAFUSER"
-				.FType = SAFTypeLibNET.SAFDataType.saftObject
+				.FType = SAFTypeLibNET.SAFDataType.SAFLink
 				.LinkObject = "SAFUSER"
 				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LnkAttr_Hidden
 				.LinkQuery = "ID=<?>"
@@ -811,7 +811,7 @@ ExFunc:
 			f = .newField
 			With f
 				.Name = "GROBJECTCAT"
-				.FType = SAFTypeLibNET.SAFDataType.saftObject
+				.FType = SAFTypeLibNET.SAFDataType.SAFLink
 				.LinkObject = "GROBJECTCAT"
 				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LnkAttr_Hidden
 				.LinkQuery = "ID=<?>"

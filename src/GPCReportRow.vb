@@ -61,7 +61,7 @@ Public Class GPCReportRow
         ' follow.
         With lField
             .Name = "ID"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldPrimaryKey) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .IndexType = IndexTypeEnum.SAFPrimaryKeyIndex
@@ -72,7 +72,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.sinteger
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
         End With
         lFields.Add(lField)
@@ -81,7 +81,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "UNITPRICE"
-            .FType = SAFDataType.sdecimal
+            .FType = SAFDataType.SAFFloat
             .attributes(ISAFFieldAttributeEnum.SAFFieldUpdatable) = True
         End With
         lFields.Add(lField)
@@ -90,7 +90,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "QUANTITY"
-            .FType = SAFDataType.sdecimal
+            .FType = SAFDataType.SAFFloat
             .attributes(ISAFFieldAttributeEnum.SAFFieldUpdatable) = True
         End With
         lFields.Add(lField)
@@ -101,7 +101,7 @@ Public Class GPCReportRow
         ' optional and allows 255.
         With lField
             .Name = "NAME"
-            .FType = SAFDataType.sstring
+            .FType = SAFDataType.SAFString
             .Size =127 
             .attributes(ISAFFieldAttributeEnum.SAFFieldMandatory) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldUpdatable) = True
@@ -113,7 +113,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "FORMULAQUANTITY"
-            .FType = SAFDataType.sdecimal
+            .FType = SAFDataType.SAFFloat
             .attributes(ISAFFieldAttributeEnum.SAFFieldUpdatable) = True
         End With
         lFields.Add(lField)
@@ -122,7 +122,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "FORMULAAMOUNT"
-            .FType = SAFDataType.sfloat
+            .FType = SAFDataType.SAFFloat
             .attributes(ISAFFieldAttributeEnum.SAFFieldUpdatable) = True
         End With
         lFields.Add(lField)
@@ -131,7 +131,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "FORMULA"
-            .FType = SAFDataType.sstring
+            .FType = SAFDataType.SAFString
             .Size =255 
             .attributes(ISAFFieldAttributeEnum.SAFFieldUpdatable) = True
             
@@ -142,7 +142,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "CODE"
-            .FType = SAFDataType.sstring
+            .FType = SAFDataType.SAFString
             .Size =127 
             .attributes(ISAFFieldAttributeEnum.SAFFieldMandatory) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldUpdatable) = True
@@ -154,7 +154,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "AMOUNT"
-            .FType = SAFDataType.sfloat
+            .FType = SAFDataType.SAFFloat
             .attributes(ISAFFieldAttributeEnum.SAFFieldUpdatable) = True
         End With
         lFields.Add(lField)
@@ -165,7 +165,7 @@ Public Class GPCReportRow
         ' the index list under SAFCreateStructure.
         With lField
             .Name = "IDGPCREPORT"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
             .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
@@ -176,7 +176,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGAREGISTER1"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
                       
@@ -187,7 +187,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGAREGISTER2"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
                       
@@ -198,7 +198,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGAREGISTER3"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
                       
@@ -209,7 +209,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGAREGISTER4"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
                       
@@ -220,7 +220,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGAREGISTER5"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
                       
@@ -231,7 +231,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGBREGISTER1"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
                       
@@ -242,7 +242,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGBREGISTER2"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
                       
@@ -253,7 +253,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGBREGISTER3"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
                       
@@ -264,7 +264,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGBREGISTER4"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
                       
@@ -275,7 +275,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGBREGISTER5"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
                       
@@ -286,7 +286,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGRTAX"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
                       
@@ -297,7 +297,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGRUNIT"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
                       
@@ -308,7 +308,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDDRSTORE"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
                       
@@ -319,7 +319,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGRARTICLE"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
             .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
@@ -330,7 +330,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGRDEPARTMENT"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
             .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
@@ -341,7 +341,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGRPROJECT"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
             .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
@@ -352,7 +352,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDBRACCOUNT"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
             .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
@@ -363,7 +363,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDWORKER"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
                       
@@ -374,7 +374,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGRCOMPANY"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
             .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
@@ -385,7 +385,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDSDINVOICEROW"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
             .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
@@ -396,7 +396,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGROBJECTCATROW"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
             .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
@@ -407,7 +407,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGDCONTRACTROW"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
             .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
@@ -418,7 +418,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "IDGDCONTRACT"
-            .FType = SAFDataType.slong
+            .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
                       
@@ -427,11 +427,11 @@ Public Class GPCReportRow
 
         'GPCREPORT
         lField = lFields.newField()
-        ' Each sobject field links one-to-one to the record whose ID matches the key column named
+        ' Each SAFLink field links one-to-one to the record whose ID matches the key column named
         ' in LinkProperty.Value. That name must match a key field defined above.
         With lField
             .Name = "GPCREPORT"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GPCREPORT"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -446,7 +446,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GAREGISTER1"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GAREGISTER1"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -461,7 +461,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GAREGISTER2"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GAREGISTER2"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -476,7 +476,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GAREGISTER3"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GAREGISTER3"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -491,7 +491,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GAREGISTER4"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GAREGISTER4"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -506,7 +506,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GAREGISTER5"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GAREGISTER5"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -521,7 +521,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GBREGISTER1"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GBREGISTER1"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -536,7 +536,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GBREGISTER2"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GBREGISTER2"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -551,7 +551,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GBREGISTER3"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GBREGISTER3"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -566,7 +566,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GBREGISTER4"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GBREGISTER4"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -581,7 +581,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GBREGISTER5"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GBREGISTER5"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -596,7 +596,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GRTAX"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GRTAX"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -611,7 +611,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GRUNIT"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GRUNIT"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -626,7 +626,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "DRSTORE"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "DRSTORE"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -641,7 +641,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GRARTICLE"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GRARTICLE"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -656,7 +656,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GRDEPARTMENT"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GRDEPARTMENT"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -671,7 +671,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GRPROJECT"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GRPROJECT"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -686,7 +686,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "BRACCOUNT"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "BRACCOUNT"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -703,7 +703,7 @@ Public Class GPCReportRow
         ' EREMPLOYEE through IDWORKER.
         With lField
             .Name = "WORKER"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "EREMPLOYEE"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -718,7 +718,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GRCOMPANY"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GRCOMPANY"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -733,7 +733,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "SDINVOICEROW"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "SDINVOICEROW"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -748,7 +748,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GROBJECTCATROW"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GROBJECTCATROW"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -763,7 +763,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GDCONTRACTROW"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GDCONTRACTROW"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -778,7 +778,7 @@ Public Class GPCReportRow
         lField = lFields.newField()
         With lField
             .Name = "GDCONTRACT"
-            .FType = SAFDataType.sobject
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GDCONTRACT"
             .LinkAttributes = LinkAttributeEnum.SAFLinkOneToOne
             .LinkQuery = "ID=<?>"
@@ -928,7 +928,7 @@ Public Class GPCReportRow
                                      ISAFObjectAttributeEnum.SAFUpdatable Or _
                                      ISAFObjectAttributeEnum.SAFProxy, True)
                 Dim lIndex As Integer = InStr(1,pIndex,".")
-                ' The part before the dot must name an sobject field defined in InitFields,
+                ' The part before the dot must name a SAFLink field defined in InitFields,
                 ' because the cast to ISAFObject fails for a plain column.
                 With CType(mData.Field(Left(pIndex,lIndex - 1)),ISAFObject)
                     .Field(Mid(pIndex,lIndex + 1)) = Value

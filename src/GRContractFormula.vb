@@ -92,7 +92,7 @@ Public Class GRContractFormula
         Field = Fields.newField
         With Field
             .Name = "TS"
-            .FType = SAFDataType.SAFDate
+            .FType = SAFDataType.SAFDateTime
             .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeNotNull) = True
 
         End With
@@ -122,7 +122,7 @@ Public Class GRContractFormula
         Field = Fields.newField
         With Field
             .Name = "ENDDATE"
-            .FType = SAFDataType.SAFDate
+            .FType = SAFDataType.SAFDateTime
             .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
 
         End With
@@ -155,7 +155,7 @@ Public Class GRContractFormula
         Field = Fields.newField
         With Field
             .Name = "BEGINDATE"
-            .FType = SAFDataType.SAFDate
+            .FType = SAFDataType.SAFDateTime
             .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
 
         End With

@@ -82,7 +82,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         Field = Fields.newField
         With Field
             .Name = "ID"
-            .FType = SAFDataType.isafLong
+            .FType = SAFDataType.SAFInteger
             .Attributes(ISAFFieldAttributeEnum.isafFldOrigin) = True
             .Attributes(ISAFFieldAttributeEnum.isafFldSystem) = True
             .IndexType = 2
@@ -92,7 +92,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         Field = Fields.newField
         With Field
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.isafInteger
+            .FType = SAFDataType.SAFInteger
             .Attributes(ISAFFieldAttributeEnum.isafFldSystem) = True
         End With
         Fields.Add(Field)
@@ -100,7 +100,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         Field = Fields.newField
         With Field
             .Name = "RECORD_STATE"
-            .FType = SAFDataType.isafChar
+            .FType = SAFDataType.SAFString
             .Size = 1
             .Attributes(ISAFFieldAttributeEnum.isafFldDirtyRead) = True
         End With
@@ -109,7 +109,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         Field = Fields.newField
         With Field
             .Name = "TS"
-            .FType = SAFDataType.isafDateTime
+            .FType = SAFDataType.SAFDateTime
             .Attributes(ISAFFieldAttributeEnum.isafFldSystem) = True
         End With
         Fields.Add(Field)
@@ -117,7 +117,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         Field = Fields.newField
         With Field
             .Name = "NAME"
-            .FType = SAFDataType.isafChar
+            .FType = SAFDataType.SAFString
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.isafFldMustEnter) = True
             .Attributes(ISAFFieldAttributeEnum.isafFldDirtyRead) = True
@@ -127,7 +127,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         Field = Fields.newField
         With Field
             .Name = "DXCODE"
-            .FType = SAFDataType.isafChar
+            .FType = SAFDataType.SAFString
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.isafFldMustEnter) = True
             .Attributes(ISAFFieldAttributeEnum.isafFldDirtyRead) = True
@@ -138,7 +138,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         Field = Fields.newField
         With Field
             .Name = "DESCRIPTION"
-            .FType = SAFDataType.isafOle
+            .FType = SAFDataType.SAFGuid
             .Attributes(ISAFFieldAttributeEnum.isafFldDirtyRead) = True
         End With
         Fields.Add(Field)
@@ -146,7 +146,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         Field = Fields.newField
         With Field
             .Name = "CODE"
-            .FType = SAFDataType.isafChar
+            .FType = SAFDataType.SAFString
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.isafFldMustEnter) = True
             .Attributes(ISAFFieldAttributeEnum.isafFldDirtyRead) = True
@@ -157,7 +157,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         Field = Fields.newField
         With Field
             .Name = "GDCONTRACT"
-            .FType = SAFDataType.isafLink
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GDCONTRACT"
             ' The child's IDGROBJECTCAT column is paired with this object's ID field, and the same
             ' column is the filter in LinkQuery.
@@ -174,7 +174,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         Field = Fields.newField
         With Field
             .Name = "GROBJECTCATROW"
-            .FType = SAFDataType.isafLink
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GROBJECTCATROW"
             ' Unlike the other two links, this one also carries isafIgnoreValidation.
             .LinkAttributes = LinkAttributeEnum.isafSetLinkProperty + LinkAttributeEnum.isafIgnoreValidation + LinkAttributeEnum.isafSetLinkObject
@@ -190,7 +190,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         Field = Fields.newField
         With Field
             .Name = "GROBJECTCATRECORD"
-            .FType = SAFDataType.isafLink
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GROBJECTCATRECORD"
             .LinkAttributes = LinkAttributeEnum.isafSetLinkProperty + LinkAttributeEnum.isafSetLinkObject
             .LinkQuery = "IDGROBJECTCAT=<?>"

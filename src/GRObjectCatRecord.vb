@@ -91,7 +91,7 @@ Public Class GRObjectCatRecord
             
             With f
                 .Name = "ID"
-                .FType = SAFNumerics
+                .FType = SAFFloat
                 .Attributes(SAFMandatory) = True
                 .Attributes(SAFIsKey) = True
                 ' ID is the only field with a unique index. The two parent-ID fields use
@@ -105,7 +105,7 @@ Public Class GRObjectCatRecord
             
             With f
                 .Name = "SYS_FLAGS"
-                .FType = SAFChars
+                .FType = SAFString
                 .Attributes(SAFIsKey) = True
             End With
             
@@ -127,7 +127,7 @@ Public Class GRObjectCatRecord
             
             With f
                 .Name = "QUANTITY"
-                .FType = SAFDouble
+                .FType = SAFFloat
                 .Attributes(SAFCalculated) = True
             End With
             
@@ -137,7 +137,7 @@ Public Class GRObjectCatRecord
             
             With f
                 .Name = "ENDNUM"
-                .FType = SAFDouble
+                .FType = SAFFloat
                 .Attributes(SAFCalculated) = True
             End With
             
@@ -157,7 +157,7 @@ Public Class GRObjectCatRecord
             
             With f
                 .Name = "BEGINNUM"
-                .FType = SAFDouble
+                .FType = SAFFloat
                 .Attributes(SAFCalculated) = True
             End With
             
@@ -167,7 +167,7 @@ Public Class GRObjectCatRecord
             
             With f
                 .Name = "AMOUNTREF"
-                .FType = SAFCurrency
+                .FType = SAFFloat
                 .Attributes(SAFCalculated) = True
             End With
             
@@ -177,7 +177,7 @@ Public Class GRObjectCatRecord
             
             With f
                 .Name = "AMOUNT"
-                .FType = SAFCurrency
+                .FType = SAFFloat
                 .Attributes(SAFCalculated) = True
                 
             End With
@@ -188,7 +188,7 @@ Public Class GRObjectCatRecord
             
             With f
                 .Name = "IDGROBJECTCATROW"
-                .FType = SAFNumerics
+                .FType = SAFFloat
                 .Attributes(SAFMandatory) = True
                 .Attributes(SAFIsKey) = True
                 .IndexType = SAFNoUnique
@@ -200,7 +200,7 @@ Public Class GRObjectCatRecord
             
             With f
                 .Name = "IDGROBJECTCAT"
-                .FType = SAFNumerics
+                .FType = SAFFloat
                 .Attributes(SAFMandatory) = True
                 .Attributes(SAFIsKey) = True
                 .IndexType = SAFNoUnique
@@ -212,7 +212,7 @@ Public Class GRObjectCatRecord
             
             With f
                 .Name = "GROBJECTCATROW"
-                .FType = SAFLinkField
+                .FType = SAFLink
                 
                 .LinkObject = "GROBJECTCATROW"
                 .LinkAttributes = SAFLinkOnDisplay + SAFLinkFilter
@@ -235,7 +235,7 @@ Public Class GRObjectCatRecord
             
             With f
                 .Name = "GROBJECTCAT"
-                .FType = SAFLinkField
+                .FType = SAFLink
                 
                 .LinkObject = "GROBJECTCAT"
                 .LinkAttributes = SAFLinkOnDisplay + SAFLinkFilter

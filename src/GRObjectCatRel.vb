@@ -42,7 +42,7 @@ Public Class GRObjectCatRel
             field = .newField
             With field
                 .Name = "ID"
-                .FType = SAFTypeLibNET.SAFDataType.ftLong
+                .FType = SAFTypeLibNET.SAFDataType.SAFInteger
                 ' ID is generated on insert and carries the clustered index. The saBaseSQL
                 ' attribute also names ID as clustered and primary, so the two must agree.
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saAutoGenerateValue) = True
@@ -54,7 +54,7 @@ Public Class GRObjectCatRel
             field = .newField
             With field
                 .Name = "SYS_FLAGS"
-                .FType = SAFTypeLibNET.SAFDataType.ftBoolean
+                .FType = SAFTypeLibNET.SAFDataType.SAFBoolean
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saKey) = True
             End With
             .Add(field)
@@ -62,7 +62,7 @@ Public Class GRObjectCatRel
             field = .newField
             With field
                 .Name = "FIELD"
-                .FType = SAFTypeLibNET.SAFDataType.ftChar
+                .FType = SAFTypeLibNET.SAFDataType.SAFString
                 ' FIELD is the only column that allows nulls and the only one editable on existing
                 ' rows.
                 .Size = 127
@@ -74,7 +74,7 @@ Public Class GRObjectCatRel
             field = .newField
             With field
                 .Name = "IDGROBJECTCATROW"
-                .FType = SAFTypeLibNET.SAFDataType.ftLong
+                .FType = SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saKey) = True
                 ' The foreign key columns are keys that can be set only on new rows, so a saved
                 ' relation row cannot be re-pointed.
@@ -85,7 +85,7 @@ Public Class GRObjectCatRel
             field = .newField
             With field
                 .Name = "IDGRCOMPANY"
-                .FType = SAFTypeLibNET.SAFDataType.ftLong
+                .FType = SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saEditableNew) = True
                 ' Each NonClustered column here needs a matching I_GRObjectCatRel_ entry in the
@@ -97,7 +97,7 @@ Public Class GRObjectCatRel
             field = .newField
             With field
                 .Name = "IDGRPROJECT"
-                .FType = SAFTypeLibNET.SAFDataType.ftLong
+                .FType = SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saEditableNew) = True
                 .IndexType = SAFTypeLibNET.IndexTypeEnum.NonClustered
@@ -107,7 +107,7 @@ Public Class GRObjectCatRel
             field = .newField
             With field
                 .Name = "IDGRDEPARTMENTCAT"
-                .FType = SAFTypeLibNET.SAFDataType.ftLong
+                .FType = SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saEditableNew) = True
                 .IndexType = SAFTypeLibNET.IndexTypeEnum.NonClustered
@@ -117,7 +117,7 @@ Public Class GRObjectCatRel
             field = .newField
             With field
                 .Name = "IDGRARTICLE"
-                .FType = SAFTypeLibNET.SAFDataType.ftLong
+                .FType = SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saEditableNew) = True
                 .IndexType = SAFTypeLibNET.IndexTypeEnum.NonClustered
@@ -127,7 +127,7 @@ Public Class GRObjectCatRel
             field = .newField
             With field
                 .Name = "GROBJECTCATROW"
-                .FType = SAFTypeLibNET.SAFDataType.ftObject
+                .FType = SAFTypeLibNET.SAFDataType.SAFLink
                 ' Object fields load the linked row. LinkProperty pairs the linked object's ID
                 ' with this row's IDGROBJECTCATROW column, which feeds the <?> in LinkQuery.
                 .LinkObject = "GROBJECTCATROW"
@@ -143,7 +143,7 @@ Public Class GRObjectCatRel
             field = .newField
             With field
                 .Name = "GRCOMPANY"
-                .FType = SAFTypeLibNET.SAFDataType.ftObject
+                .FType = SAFTypeLibNET.SAFDataType.SAFLink
                 .LinkObject = "GRCOMPANY"
                 .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.saOptimistInnerJoin
                 .LinkQuery = "ID=<?>"
@@ -157,7 +157,7 @@ Public Class GRObjectCatRel
             field = .newField
             With field
                 .Name = "GRPROJECT"
-                .FType = SAFTypeLibNET.SAFDataType.ftObject
+                .FType = SAFTypeLibNET.SAFDataType.SAFLink
                 .LinkObject = "GRPROJECT"
                 .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.saOptimistInnerJoin
                 .LinkQuery = "ID=<?>"
@@ -171,7 +171,7 @@ Public Class GRObjectCatRel
             field = .newField
             With field
                 .Name = "GRDEPARTMENTCAT"
-                .FType = SAFTypeLibNET.SAFDataType.ftObject
+                .FType = SAFTypeLibNET.SAFDataType.SAFLink
                 .LinkObject = "GRDEPARTMENTCAT"
                 .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.saOptimistInnerJoin
                 .LinkQuery = "ID=<?>"
@@ -185,7 +185,7 @@ Public Class GRObjectCatRel
             field = .newField
             With field
                 .Name = "GRARTICLE"
-                .FType = SAFTypeLibNET.SAFDataType.ftObject
+                .FType = SAFTypeLibNET.SAFDataType.SAFLink
                 .LinkObject = "GRARTICLE"
                 .LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.saOptimistInnerJoin
                 .LinkQuery = "ID=<?>"

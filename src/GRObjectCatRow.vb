@@ -107,7 +107,7 @@ Public Class GRObjectCatRow
         ' the ID field
         With mField
             .Name = "ID"
-            .FType = SAFTypeLibNET.SAFDataType.saftINTEGER
+            .FType = SAFTypeLibNET.SAFDataType.SAFInteger
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.isafPrimaryKey) = True
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.isafQUnique) = True
             .IndexType = IndexTypeEnum.indexTypeIntClustered
@@ -119,7 +119,7 @@ Public Class GRObjectCatRow
         ' SYS_FLAGS
         With mField
             .Name = "SYS_FLAGS"
-            .FType = SAFTypeLibNET.SAFDataType.saftLONG
+            .FType = SAFTypeLibNET.SAFDataType.SAFInteger
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.isafQUnique) = True
         End With
         mFields.Add(mField)
@@ -129,7 +129,7 @@ Public Class GRObjectCatRow
         ' RATIO
         With mField
             .Name = "RATIO"
-            .FType = SAFDataType.saftEXTENDED
+            .FType = SAFDataType.SAFFloat
             .Attributes(ISAFFieldAttributeEnum.isafUpdatable) = True
         End With
         mFields.Add(mField)
@@ -138,7 +138,7 @@ Public Class GRObjectCatRow
         ' QUANTITY
         With mField
             .Name = "QUANTITY"
-            .FType = SAFDataType.saftEXTENDED
+            .FType = SAFDataType.SAFFloat
             .Attributes(ISAFFieldAttributeEnum.isafUpdatable) = True
         End With
         mFields.Add(mField)
@@ -147,7 +147,7 @@ Public Class GRObjectCatRow
         ' ENDDATE
         With mField
             .Name = "ENDDATE"
-            .FType = SAFDataType.saftDATETIME
+            .FType = SAFDataType.SAFDateTime
             .Attributes(ISAFFieldAttributeEnum.isafUpdatable) = True
         End With
         mFields.Add(mField)
@@ -156,7 +156,7 @@ Public Class GRObjectCatRow
         ' DXCODE
         With mField
             .Name = "DXCODE"
-            .FType = SAFDataType.saftSTRING
+            .FType = SAFDataType.SAFString
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.isafVisible) = True
             .Attributes(ISAFFieldAttributeEnum.isafUpdatable) = True
@@ -170,7 +170,7 @@ Public Class GRObjectCatRow
         ' DEVICENO
         With mField
             .Name = "DEVICENO"
-            .FType = SAFDataType.saftSTRING
+            .FType = SAFDataType.SAFString
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.isafVisible) = True
             .Attributes(ISAFFieldAttributeEnum.isafUpdatable) = True
@@ -181,7 +181,7 @@ Public Class GRObjectCatRow
         ' DEVICEDATA
         With mField
             .Name = "DEVICEDATA"
-            .FType = SAFDataType.saftSTRING
+            .FType = SAFDataType.SAFString
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.isafVisible) = True
             .Attributes(ISAFFieldAttributeEnum.isafUpdatable) = True
@@ -192,7 +192,7 @@ Public Class GRObjectCatRow
         ' BEGINNUM
         With mField
             .Name = "BEGINNUM"
-            .FType = SAFDataType.saftEXTENDED
+            .FType = SAFDataType.SAFFloat
             .Attributes(ISAFFieldAttributeEnum.isafUpdatable) = True
         End With
         mFields.Add(mField)
@@ -201,7 +201,7 @@ Public Class GRObjectCatRow
         ' BEGINDATE
         With mField
             .Name = "BEGINDATE"
-            .FType = SAFDataType.saftDATETIME
+            .FType = SAFDataType.SAFDateTime
             .Attributes(ISAFFieldAttributeEnum.isafUpdatable) = True
         End With
         mFields.Add(mField)
@@ -210,7 +210,7 @@ Public Class GRObjectCatRow
         'AMOUNTREF
         With mField
             .Name = "AMOUNTREF"
-            .FType = SAFDataType.saftCURRENCY
+            .FType = SAFDataType.SAFFloat
             .Attributes(ISAFFieldAttributeEnum.isafUpdatable) = True
         End With
         mFields.Add(mField)
@@ -219,7 +219,7 @@ Public Class GRObjectCatRow
         'AMOUNT
         With mField
             .Name = "AMOUNT"
-            .FType = SAFDataType.saftCURRENCY
+            .FType = SAFDataType.SAFFloat
             .Attributes(ISAFFieldAttributeEnum.isafUpdatable) = True
         End With
         mFields.Add(mField)
@@ -229,7 +229,7 @@ Public Class GRObjectCatRow
         With mField
             ' IDGROBJECTCAT is also the clustered key named in the clustering attributes.
             .Name = "IDGROBJECTCAT"
-            .FType = SAFDataType.saftINTEGER
+            .FType = SAFDataType.SAFInteger
             .Attributes(ISAFFieldAttributeEnum.isafQUnique) = True
             .Attributes(ISAFFieldAttributeEnum.isafMandatory) = True
         End With
@@ -239,7 +239,7 @@ Public Class GRObjectCatRow
         ' IDAMOUNTFORMULA
         With mField
             .Name = "IDAMOUNTFORMULA"
-            .FType = SAFDataType.saftINTEGER
+            .FType = SAFDataType.SAFInteger
             .Attributes(ISAFFieldAttributeEnum.isafQUnique) = True
             .Attributes(ISAFFieldAttributeEnum.isafMandatory) = True
         End With
@@ -249,7 +249,7 @@ Public Class GRObjectCatRow
         ' IDQUANTITYFORMULA
         With mField
             .Name = "IDQUANTITYFORMULA"
-            .FType = SAFDataType.saftINTEGER
+            .FType = SAFDataType.SAFInteger
             .Attributes(ISAFFieldAttributeEnum.isafQUnique) = True
             .Attributes(ISAFFieldAttributeEnum.isafMandatory) = True
         End With
@@ -259,7 +259,7 @@ Public Class GRObjectCatRow
         ' IDGRARTICLE
         With mField
             .Name = "IDGRARTICLE"
-            .FType = SAFDataType.saftINTEGER
+            .FType = SAFDataType.SAFInteger
             .Attributes(ISAFFieldAttributeEnum.isafQUnique) = True
             .Attributes(ISAFFieldAttributeEnum.isafMandatory) = True
             .IndexType = IndexTypeEnum.SAFNormalIndex
@@ -270,7 +270,7 @@ Public Class GRObjectCatRow
         ' GROBJECTCAT
         With mField
             .Name = "GROBJECTCAT"
-            .FType = SAFDataType.saftOBJECT
+            .FType = SAFDataType.SAFLink
             ' In these link fields, LinkProperty.Name is the column used in LinkQuery, and
             ' LinkProperty.Value names this row's field that supplies the value.
             .LinkObject = "GROBJECTCAT"
@@ -287,7 +287,7 @@ Public Class GRObjectCatRow
         ' GROBJECTCATRECORD
         With mField
             .Name = "GROBJECTCATRECORD"
-            .FType = SAFDataType.saftOBJECT
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GROBJECTCATRECORD"
             ' Adding the flags equals Or-ing them only while each flag is a distinct bit and none
             ' is listed twice.
@@ -306,7 +306,7 @@ Public Class GRObjectCatRow
         ' AMOUNTFORMULA
         With mField
             .Name = "AMOUNTFORMULA"
-            .FType = SAFDataType.saftOBJECT
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GRCONTRACTFORMULA"
             .LinkAttributes = LinkAttributeEnum.isafOBJNodeFlag
             .LinkQuery = "ID=<?>"
@@ -321,7 +321,7 @@ Public Class GRObjectCatRow
         ' QUANTITYFORMULA
         With mField
             .Name = "QUANTITYFORMULA"
-            .FType = SAFDataType.saftOBJECT
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GRCONTRACTFORMULA"
             .LinkAttributes = LinkAttributeEnum.isafOBJNodeFlag
             .LinkQuery = "ID=<?>"
@@ -336,7 +336,7 @@ Public Class GRObjectCatRow
         ' GRARTICLE
         With mField
             .Name = "GRARTICLE"
-            .FType = SAFDataType.saftOBJECT
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GRARTICLE"
             .LinkAttributes = LinkAttributeEnum.isafOBJNodeFlag
             .LinkQuery = "ID=<?>"
@@ -351,7 +351,7 @@ Public Class GRObjectCatRow
         ' GROBJECTCATREL
         With mField
             .Name = "GROBJECTCATREL"
-            .FType = SAFDataType.saftOBJECT
+            .FType = SAFDataType.SAFLink
             .LinkObject = "GROBJECTCATREL"
             .LinkAttributes = LinkAttributeEnum.isafMULTIPLE + LinkAttributeEnum.isafPRIVATE + LinkAttributeEnum.isafOBJListFlag
             .LinkQuery = "IDGROBJECTCATROW=<?>"

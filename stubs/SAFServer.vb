@@ -50,14 +50,14 @@ Public Class SAFServer
 
     Private Shared Function ColumnType(ByVal f As ISAFField) As String
         If String.Equals(f.Name, "ID", StringComparison.OrdinalIgnoreCase) Then Return "INTEGER PRIMARY KEY"
-        Select Case CInt(f.FType)
-            Case 4
+        Select Case f.FType
+            Case SAFDataType.SAFInteger
                 Return If(f.Name.StartsWith("ID", StringComparison.OrdinalIgnoreCase), "INTEGER", "INTEGER DEFAULT 0")
-            Case 3, 11
+            Case SAFDataType.SAFFlags, SAFDataType.SAFBoolean
                 Return "INTEGER DEFAULT 0"
-            Case 5
+            Case SAFDataType.SAFFloat
                 Return "REAL DEFAULT 0"
-            Case 8
+            Case SAFDataType.SAFDateTime
                 Return "DATETIME DEFAULT '" & SAFConnect.EmptyDateText & "'"
             Case Else
                 Return "TEXT DEFAULT ''"

@@ -5,19 +5,15 @@
 Namespace Mellaria.SAF.SAFTypeLibNET
 
     Public Enum SAFDataType
-        SAFFlags = 3 : SAFBitFields = 3 : SAFR_dtFlags = 3 : dtBinary = 3
-        SAFInt = 4 : SAFInteger = 4 : SAFR_dtInteger4 = 4 : dtInteger = 4 : ftLong = 4 : isafInteger = 4 : isafLong = 4
-        saftINTEGER = 4 : saftLONG = 4 : saftShort = 4 : sinteger = 4 : slong = 4
-        SAFFloat = 5 : SAFMoney = 5 : SAFR_dtMoney = 5 : SAFR_dtNumeric = 5 : dtDouble = 5 : saftCURRENCY = 5
-        saftEXTENDED = 5 : sdecimal = 5 : sfloat = 5 : SAFNumerics = 5 : SAFDouble = 5 : SAFCurrency = 5
-        SAFDate = 8 : SAFDateTime = 8 : SAFR_dtDate = 8 : dtDateTime = 8 : isafDateTime = 8 : saftDATETIME = 8 : saftDate = 8
-        SAFChar = 10 : SAFString = 10 : SAFR_dtString = 10 : dtString = 10 : ftChar = 10 : isafChar = 10
-        saftSTRING = 10 : sstring = 10 : SAFChars = 10
-        ftBoolean = 11
-        SAFText = 12 : adLongVarChar = 12 : saftTextMemo = 12
-        isafOle = 15
-        SAFLink = 1000 : SAFR_dtObject = 1000 : dtObject = 1000 : ftObject = 1000 : isafLink = 1000
-        saftOBJECT = 1000 : sobject = 1000 : SAFLinkField = 1000
+        SAFFlags = 3
+        SAFInteger = 4
+        SAFFloat = 5
+        SAFDateTime = 8
+        SAFString = 10
+        SAFBoolean = 11
+        SAFText = 12
+        SAFGuid = 15
+        SAFLink = 1000
     End Enum
 
     Public Enum ISAFObjectAttributeEnum
