@@ -117,7 +117,7 @@ Module Program
             obj.Field(a.Substring(0, eq)) = Value(obj, a.Substring(0, eq), a.Substring(eq + 1))
         Next
         If Not obj.Update() Then
-            Console.WriteLine(obj.Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_ErrDescription))
+            Console.WriteLine(obj.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription))
             Return 1
         End If
         ' As the host does after a save.

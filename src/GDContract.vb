@@ -37,7 +37,7 @@ Public Class GDContract
         mData.Field("TS") = Now
         If CStr(mData.Field("DocGUID")) = "" Then mData.Field("DocGUID") = Guid.NewGuid().ToString()
         ISAFObject_Update = mData.Update()
-        If Not ISAFObject_Update Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_ErrDescription)
+        If Not ISAFObject_Update Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
     End Function
 
 #End Region
@@ -564,7 +564,7 @@ Public Class GDContract
 			' A validation failure aborts the whole run. Invoices already saved for earlier
 			' contracts stay in place.
 			If Not row.IsValid Then
-				sErrDesc = oServer.Translate("Err_CreateDoc") & vbCrLf & row.Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_ErrDescription)
+				sErrDesc = oServer.Translate("Err_CreateDoc") & vbCrLf & row.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
 				row.Execute("EnableLogging")
 				GoTo ErrRoutine
 			End If
@@ -1830,7 +1830,7 @@ CleanUp:
 		ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
 	End Function
 
-	Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.findFirst) As Boolean Implements ISAFObject.Find
+	Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindDirectionAll) As Boolean Implements ISAFObject.Find
 		ISAFObject_Find = mData.Find(vFind, direction)
 	End Function
 
@@ -1922,7 +1922,7 @@ CleanUp:
 			Dim vIsValid As Boolean = mData.IsValid
 
 			If Not vIsValid Then
-				mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_ErrDescription)
+				mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
 				Return False
 			End If
 

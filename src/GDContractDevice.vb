@@ -95,8 +95,8 @@ Public Class GDContractDevice
             lField = .newField
             With lField
                 ' IDGDCONTRACT and IDGRDEVICETYPE are read-only and indexed. The index names
-                ' returned for sabDefaultIndex refer to them, so renaming a field here means
-                ' renaming it there too.
+                ' returned for SAFObjectAttributeDefaultParams refer to them, so renaming a field
+                ' here means renaming it there too.
                 .Name = "IDGDCONTRACT"
                 .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.sadsaReadOnly) = True
@@ -185,7 +185,7 @@ Public Class GDContractDevice
 
     Private Function [Update]() As Boolean Implements ISAFObject.Update
         [Update] = mData.Update()
-        If Not [Update] Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.sabValidMessage)
+        If Not [Update] Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
     End Function
 
     Private Function CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate
@@ -239,7 +239,7 @@ Public Class GDContractDevice
     End Function
 
 
-    Private Function [Find](ByVal vFind As String, Optional ByVal direction As Mellaria.SAF.SAFTypeLibNET.SAFFindDirectionEnum = Mellaria.SAF.SAFTypeLibNET.SAFFindDirectionEnum.dfdFindFirst) As Boolean Implements ISAFObject.Find
+    Private Function [Find](ByVal vFind As String, Optional ByVal direction As Mellaria.SAF.SAFTypeLibNET.SAFFindDirectionEnum = Mellaria.SAF.SAFTypeLibNET.SAFFindDirectionEnum.SAFFindDirectionAll) As Boolean Implements ISAFObject.Find
         [Find] = mData.Find(vFind, direction)
     End Function
 
@@ -347,9 +347,9 @@ Public Class GDContractDevice
         Get
             [IsValid] = mData.IsValid
             ' mErrorDescription is written only when validation or Update fails, so after a later
-            ' success sabValidMessage still returns the last failure text.
+            ' success SAFObjectAttributeErrorDescription still returns the last failure text.
             If Not [IsValid] Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.sabValidMessage)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
             Else
                 If mData.EOF Then [IsValid] = True
             End If
@@ -372,14 +372,14 @@ Public Class GDContractDevice
             Select Case index
                 ' A fresh params set is built on every read. "ID" is both the clustered and the
                 ' primary key, and there is one single-field index per foreign key.
-                Case ISAFObjectAttributeEnum.sabDefaultIndex
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeDefaultParams
                     Dim aa As Mellaria.SAF.SAFParamsTypeLib.ISAFParams = mSAFConnect.Parent.newISAFParams
                     ServFunctions.SAFServFunctions.ParamsValue(aa, "Clustered") = "ID"
                     ServFunctions.SAFServFunctions.ParamsValue(aa, "Primary") = "ID"
                     ServFunctions.SAFServFunctions.ParamsValue(aa, "I_GDContractDevice_IDGDCONTRACT", "Field_1") = "IDGDCONTRACT"
                     ServFunctions.SAFServFunctions.ParamsValue(aa, "I_GDContractDevice_IDGRDEVICETYPE", "Field_1") = "IDGRDEVICETYPE"
                     Return aa
-                Case ISAFObjectAttributeEnum.sabLinks
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeRelatedObjects
                     ' This is a 2x3 Object array with bounds 0..1 and 0..2. Each row holds a
                     ' linked type, its key column that refers back to this object, and a flag.
                     ' Adding a link means enlarging the first bound.
@@ -391,13 +391,13 @@ Public Class GDContractDevice
                     aa(1, 1) = "IDGDCONTRACTDEVICE"
                     aa(1, 2) = True
                     Return aa
-                Case ISAFObjectAttributeEnum.sabValidMessage
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription
-                ' Edit and delete modes always read False here, whatever mData holds. Setting them
-                ' still passes through to mData.
-                Case ISAFObjectAttributeEnum.sabEditMode
+                ' Deleting and adding records always read as not allowed here, whatever mData
+                ' holds. Setting them still passes through to mData.
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeAllowDelete
                     Return False
-                Case ISAFObjectAttributeEnum.sabDeleteMode
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeAllowAddNew
                     Return False
                 Case Else
                     ' All other attributes come from the data engine unchanged.

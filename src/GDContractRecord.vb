@@ -186,7 +186,7 @@ End Function
     End Function
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
         ISAFObject_Update = mData.Update
-        If Not ISAFObject_Update Then mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFR_omErrorDescription)
+        If Not ISAFObject_Update Then mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
     End Function
     Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate
         Return mData.CancelUpdate
@@ -217,7 +217,7 @@ End Function
     Private Function ISAFObject_Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements ISAFObject.Requery
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = 0) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindDirectionAll) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
     Private Function ISAFObject_ChangeStructure(ByVal newFields As SAFTypeLibNET.ISAFFields) As Boolean Implements ISAFObject.ChangeStructure
@@ -298,9 +298,9 @@ End Function
         Get
             Dim b As Boolean = mData.IsValid
             If Not b Then
-                ' The data object's error text is kept here so Attributes(SAFR_omErrorDescription)
-                ' can return it after the check fails.
-                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFR_omErrorDescription)
+                ' The data object's error text is kept here so
+                ' Attributes(SAFObjectAttributeErrorDescription) can return it after the check fails.
+                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 Return False
             ElseIf mData.EOF() Then
                 Return True
@@ -324,7 +324,7 @@ End Function
                 ' These index definitions must stay in step with InitFields. ID is both clustered
                 ' and primary, and the two named indexes cover the non-unique fields
                 ' IDGDCONTRACTDEVICE and IDGDCONTRACT.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFR_omFieldProperties
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeDefaultParams
                     Dim prs As SAFParamsTypeLib.ISAFParams
                     prs = mSAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(prs, "Clustered") = "ID"
@@ -332,11 +332,11 @@ End Function
                     SAFServFunctions.ParamsValue(prs, "I_GDContractRecord_IDGDCONTRACTDEVICE", "Field_1") = "IDGDCONTRACTDEVICE"
                     SAFServFunctions.ParamsValue(prs, "I_GDContractRecord_IDGDCONTRACT", "Field_1") = "IDGDCONTRACT"
                     Return prs
-                Case ISAFObjectAttributeEnum.SAFR_omErrorDescription : Return mErrorDescription
-                ' This record type always reports itself as non-exclusive and writable, whatever
-                ' the data object holds.
-                Case ISAFObjectAttributeEnum.SAFR_omExclusive : Return False
-                Case ISAFObjectAttributeEnum.SAFR_omReadOnly : Return False
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription : Return mErrorDescription
+                ' This record type always reports that records may not be deleted or added,
+                ' whatever the data object holds.
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeAllowDelete : Return False
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeAllowAddNew : Return False
                 Case Else : Return mData.Attributes(index)
             End Select
         End Get

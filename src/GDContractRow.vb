@@ -720,7 +720,7 @@ Imports Mellaria.SAF.ServFunctions
     '---------------------------------------------------------
     Private Function Update() As Boolean Implements ISAFObject.Update
         Update = mData.Update()
-        If Not Update Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrDesc)
+        If Not Update Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
     End Function
 
     '---------------------------------------------------------
@@ -771,7 +771,7 @@ Imports Mellaria.SAF.ServFunctions
     End Function
 
     '---------------------------------------------------------
-    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = 0) As Boolean Implements ISAFObject.Find
+    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindDirectionAll) As Boolean Implements ISAFObject.Find
         Find = mData.Find(vFind, direction)
     End Function
 
@@ -868,7 +868,7 @@ Imports Mellaria.SAF.ServFunctions
             Dim b As Boolean
             b = mData.IsValid
             If Not b Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrDesc)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 IsValid = False
                 Exit Property
             ElseIf mData.EOF Then
@@ -893,7 +893,7 @@ Imports Mellaria.SAF.ServFunctions
     Private Property Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
             Select Case index
-                Case ISAFObjectAttributeEnum.SAFClusterChildReq
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeDefaultParams
                     Dim params As ISAFParams
                     params = mSAFConnect.Parent.newISAFParams()
                     SAFServFunctions.ParamsValue(params, "Clustered") = "IDGDContract"
@@ -904,17 +904,17 @@ Imports Mellaria.SAF.ServFunctions
                     SAFServFunctions.ParamsValue(params, "I_GDContractRow_IDGROBJECTCATROW", "Field_1") = "IDGROBJECTCATROW"
                     SAFServFunctions.ParamsValue(params, "I_GDContractRow_IDGDCONTRACTDEVICE", "Field_1") = "IDGDCONTRACTDEVICE"
                     Return params
-                Case ISAFObjectAttributeEnum.SAFDetailReq
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeRelatedObjects
                     Dim detArr(0, 2) As Object
                     detArr(0, 0) = "GPCReportRow"
                     detArr(0, 1) = "IDGDCONTRACTROW"
                     detArr(0, 2) = False
                     Return detArr
-                Case ISAFObjectAttributeEnum.SAFErrDesc
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription
-                Case ISAFObjectAttributeEnum.SAFHasChanges
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeAllowDelete
                     Return False
-                Case ISAFObjectAttributeEnum.SAFHasNoReference
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeAllowAddNew
                     Return False
                 Case ISAFObjectAttributeEnum.SAFMoveNext, ISAFObjectAttributeEnum.SAFMovePrev
                     Dim params As ISAFParams

@@ -844,7 +844,7 @@ ExFunc:
 	Private Function SAFObject_Update() As Boolean Implements SAFTypeLibNET.ISAFObject.Update
 		CheckIDFields(mData)
 		SAFObject_Update = mData.Update
-		If Not SAFObject_Update AndAlso SAFObject_IsValid Then mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sofAttrErrDescription)
+		If Not SAFObject_Update AndAlso SAFObject_IsValid Then mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
 	End Function
 
 	Private Function SAFObject_CancelUpdate() As Boolean Implements SAFTypeLibNET.ISAFObject.CancelUpdate
@@ -885,7 +885,7 @@ ExFunc:
 		Return mData.Requery(memberQuery, deep, localQuery)
 	End Function
 
-	Private Function SAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.sofFindStartFrom) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
+	Private Function SAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.SAFFindDirectionAll) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
 		SAFObject_Find = mData.Find(vFind, direction)
 	End Function
 
@@ -979,25 +979,25 @@ ExFunc:
 	Private Property SAFObject_Attributes(ByVal index As SAFTypeLibNET.ISAFObjectAttributeEnum) As Object Implements SAFTypeLibNET.ISAFObject.Attributes
 		Get
 			Select Case index
-				Case SAFTypeLibNET.ISAFObjectAttributeEnum.sofClusteredAttr
+				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeDefaultParams
 					Dim params As SAFParamsTypeLib.ISAFParams = mSAFConnect.Parent.newISAFParams
 					ParamsValue(params, "Clustered") = "ID"
 					ParamsValue(params, "Primary") = "ID"
 					ParamsValue(params, "I_GPCReport_IDGROBJECTCAT", "Field_1") = "IDGROBJECTCAT"
 					Return params
-				Case SAFTypeLibNET.ISAFObjectAttributeEnum.sofArrayAttr
+				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeRelatedObjects
 					Dim ar(0, 2) As Object
 					ar(0, 0) = "GPCReportRow"
 					ar(0, 1) = "IDGPCREPORT"
 					ar(0, 2) = False
 					Return ar
-				Case SAFTypeLibNET.ISAFObjectAttributeEnum.sofAttrErrDescription
+				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
 					Return mErrorDescription
-				Case SAFTypeLibNET.ISAFObjectAttributeEnum.sofAttrEnableEvents
+				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeAllowDelete
 					Return False
-				Case SAFTypeLibNET.ISAFObjectAttributeEnum.sofAttrConfirmNew
+				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeAllowAddNew
 					Return False
-				Case SAFTypeLibNET.ISAFObjectAttributeEnum.sofAttrRevision
+				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeAudits
 					Return 3107
 				Case Else
 					Return mData.Attributes(index)

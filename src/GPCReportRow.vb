@@ -162,7 +162,7 @@ Public Class GPCReportRow
         'IDGPCREPORT
         lField = lFields.newField()
         ' Every foreign key ID is not null. Only the ones given SAFForeignKeyIndex also appear in
-        ' the index list under SAFCreateStructure.
+        ' the index list under SAFObjectAttributeDefaultParams.
         With lField
             .Name = "IDGPCREPORT"
             .FType = SAFDataType.SAFInteger
@@ -826,7 +826,7 @@ Public Class GPCReportRow
         Dim lUpdate As Boolean
         'NO Override
         lUpdate = mData.Update()
-        If Not lUpdate Then mErrorDescription = CType(mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription),String)
+        If Not lUpdate Then mErrorDescription = CType(mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription),String)
         
         
         
@@ -877,7 +877,7 @@ Public Class GPCReportRow
         Return mData.Requery(memberQuery,deep,localQuery)
     End Function
 
-    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindAll) As Boolean Implements ISAFObject.Find
+    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindDirectionAll) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind,direction)
     End Function
     
@@ -990,9 +990,9 @@ Public Class GPCReportRow
             Dim lIsValid As Boolean = mData.IsValid
             If Not lIsValid Then
                 ' The error text is saved only on failure and is never cleared, so
-                ' SAFErrorDescription keeps returning the last failure text after later checks
-                ' succeed.
-                mErrorDescription = CType(mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription),String)
+                ' SAFObjectAttributeErrorDescription keeps returning the last failure text after later
+                ' checks succeed.
+                mErrorDescription = CType(mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription),String)
                 Return False
             Else
                 ' Whenever mData reports valid, this property returns True, whether or not it is
@@ -1016,7 +1016,7 @@ Public Class GPCReportRow
         Get
             Dim pParams As ISAFParams
             Select Case index
-                Case ISAFObjectAttributeEnum.SAFCreateStructure
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeDefaultParams
                     ' A fresh params object is built on every read of this attribute; nothing is
                     ' cached.
                     pParams = mSAFConnect.Parent.newISAFParams()
@@ -1038,13 +1038,13 @@ Public Class GPCReportRow
                     'NO OVERRIDE
                     
                     Return pParams
-                Case ISAFObjectAttributeEnum.SAFErrorDescription
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription
                     
-                Case ISAFObjectAttributeEnum.SAFErrorNumber
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeAllowDelete
                     Return False
                 
-                Case ISAFObjectAttributeEnum.SAFVirtualStruct
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeAllowAddNew
                     Return False
                 
                 ' Every attribute not handled above is read from mData.
@@ -1055,9 +1055,10 @@ Public Class GPCReportRow
             
         End Get
         Set
-            ' Setting SAFCreateStructure, SAFErrorDescription, SAFErrorNumber or SAFVirtualStruct
-            ' writes to mData. The getter answers those four itself, so a value written for them
-            ' is not read back through this object. As in Field, objects other than strings go by
+            ' Setting SAFObjectAttributeDefaultParams, SAFObjectAttributeErrorDescription,
+            ' SAFObjectAttributeAllowDelete or SAFObjectAttributeAllowAddNew writes to mData. The
+            ' getter answers those four itself, so a value written for them is not read back
+            ' through this object. As in Field, objects other than strings go by
             ' reference and everything else through let_Attributes.
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Attributes(index) = Value

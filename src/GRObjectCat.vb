@@ -22,7 +22,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         Get
             'Checks the local object validity
             If Not (mData.IsValid) Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.isafErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 Return False
             End If
             'if the object is empty, no invalid condition has the meaning
@@ -252,7 +252,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
 
         Dim lRetVal As Boolean
         lRetVal = mData.Update()
-        If Not lRetVal AndAlso IsValid Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.isafErrorDescription)
+        If Not lRetVal AndAlso IsValid Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
         Return lRetVal
     End Function
     Private Function ISAFObject_CancelUpdate() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.CancelUpdate
@@ -291,7 +291,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = 0) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.SAFFindDirectionAll) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
@@ -406,7 +406,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
             Select Case index
                 ' These attributes are answered here. Any index not listed falls through to the
                 ' engine.
-                Case ISAFObjectAttributeEnum.isafClusteredIndexes
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeDefaultParams
                     'Clustered index
                     Dim param As ISAFParams
                     ' The unique indexes on DXCODE and CODE match the fields declared with
@@ -421,7 +421,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
                     param.ParamsValue("U_GRObjectCat_CODE", "Field_1") = "CODE"
                     Return param
 
-                Case ISAFObjectAttributeEnum.isafDependentObjects
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeRelatedObjects
 
                     ' The bounds are inclusive, so this is a 4 x 3 array. Each row holds a
                     ' dependent object, its foreign key column back to this ID, and a Boolean
@@ -443,13 +443,13 @@ Imports Mellaria.SAF.SAFParamsTypeLib
 
                 ' This returns the text set by IsValid or a failed Update in this class, not the
                 ' engine's own attribute.
-                Case ISAFObjectAttributeEnum.isafErrorDescription
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription
-                Case ISAFObjectAttributeEnum.isafMustExecute
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeAllowDelete
                     Return False
-                Case ISAFObjectAttributeEnum.isafItButsAlredyDone
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeAllowAddNew
                     Return False
-                Case ISAFObjectAttributeEnum.isafType
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeAudits
                     Return 3111
 
             End Select

@@ -285,7 +285,7 @@ Public Class GRObjectCatRecord
             Implements ISAFObject.Update
     
         ISAFObject_Update = mData.Update()
-        If Not ISAFObject_Update Then mErrorDescription = mData.Attributes(SAFObjectErrorDescription)
+        If Not ISAFObject_Update Then mErrorDescription = mData.Attributes(SAFObjectAttributeErrorDescription)
         
     End Function
     
@@ -354,7 +354,7 @@ Public Class GRObjectCatRecord
         ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
     
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = Nothing) As Boolean _
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindDirectionAll) As Boolean _
         Implements ISAFObject.Find
 
         ISAFObject_Find = mData.Find(vFind, direction)
@@ -530,10 +530,10 @@ Public Class GRObjectCatRecord
             If Not Val Then
             
                 ' The error attributes are read as one combined request and kept, so
-                ' Item(SAFObjectErrorDescription) can return them after this check. The text is
-                ' replaced only on the next failed check or Update and is never cleared on success.
+                ' Item(SAFObjectAttributeErrorDescription) can return them after this check. The text
+                ' is replaced only on the next failed check or Update and is never cleared on success.
                 mErrorDescription = mData.Attributes( _
-                    SAFObjectErrorDescription + _
+                    SAFObjectAttributeErrorDescription + _
                     SAFObjectErrorSource + _
                     SAFObjectErrorDebugInfo _
                 )
@@ -579,7 +579,7 @@ Public Class GRObjectCatRecord
             
             Select Case index
             
-                Case SAFObjectLinksDefinition 'Colecci?n de v?nculos
+                Case SAFObjectAttributeDefaultParams 'Colecci?n de v?nculos
                     
                     Dim oParams As ISAFParams
                     
@@ -596,17 +596,17 @@ Public Class GRObjectCatRecord
                     
                     ISAFObject_Item = oParams
 
-            Case SAFObjectErrorDescription
+            Case SAFObjectAttributeErrorDescription
                 
                 ISAFObject_Item = mErrorDescription
                 
-            ' Update and delete capability are always reported as False here, whatever mData
+            ' Deleting and adding records are always reported as not allowed here, whatever mData
             ' holds. Unlisted attributes fall through to mData.
-            Case SAFObjectCanUpdate
+            Case SAFObjectAttributeAllowDelete
                 
                 ISAFObject_Item = False
         
-            Case SAFObjectCanDelete
+            Case SAFObjectAttributeAllowAddNew
                 
                 ISAFObject_Item = False
             

@@ -43,8 +43,9 @@ Public Class GRObjectCatRel
             With field
                 .Name = "ID"
                 .FType = SAFTypeLibNET.SAFDataType.SAFInteger
-                ' ID is generated on insert and carries the clustered index. The saBaseSQL
-                ' attribute also names ID as clustered and primary, so the two must agree.
+                ' ID is generated on insert and carries the clustered index. The
+                ' SAFObjectAttributeDefaultParams attribute also names ID as clustered and primary, so
+                ' the two must agree.
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saAutoGenerateValue) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saKey) = True
                 .IndexType = SAFTypeLibNET.IndexTypeEnum.Clustered
@@ -89,7 +90,7 @@ Public Class GRObjectCatRel
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saEditableNew) = True
                 ' Each NonClustered column here needs a matching I_GRObjectCatRel_ entry in the
-                ' saBaseSQL attribute.
+                ' SAFObjectAttributeDefaultParams attribute.
                 .IndexType = SAFTypeLibNET.IndexTypeEnum.NonClustered
             End With
             .Add(field)
@@ -224,7 +225,7 @@ Public Class GRObjectCatRel
         Dim ret As Boolean
         'Call default
         ret = mData.Update
-        If Not ret Then mErrorDescription = CStr(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saErrorDescription))
+        If Not ret Then mErrorDescription = CStr(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription))
         ' A failed Update returns False in the same way.
         If Not ret Then Exit Function
         ISAFObject_Update = ret
@@ -268,7 +269,7 @@ Public Class GRObjectCatRel
         ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = 0) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.SAFFindDirectionAll) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
         ISAFObject_Find = mData.Find(vFind, direction)
     End Function
 
@@ -357,15 +358,15 @@ Public Class GRObjectCatRel
     End Property
 
     ''' <summary>
-    ''' On failure, mData's error text is copied so saErrorDescription can return it. It is not
-    ''' cleared on success, so it holds the last failure.
+    ''' On failure, mData's error text is copied so SAFObjectAttributeErrorDescription can return
+    ''' it. It is not cleared on success, so it holds the last failure.
     ''' </summary>
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements SAFTypeLibNET.ISAFObject.IsValid
         Get
             Dim valid As Boolean
             valid = mData.IsValid
             If Not valid Then
-                mErrorDescription = CStr(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saErrorDescription))
+                mErrorDescription = CStr(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription))
                 Exit Property
             End If
             ' With no current record (EOF), the object counts as valid.
@@ -392,7 +393,7 @@ Public Class GRObjectCatRel
             Select Case index
                 ' This builds the index settings. "Clustered" and "Primary" both use ID, and each
                 ' foreign key gets its own single-column index, with Field_1 as its first column.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saBaseSQL
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeDefaultParams
                     prms = mSAFConnect.Parent.newISAFParams
                     ParamsValue(prms, New String() {"Clustered"}) = "ID"
                     ParamsValue(prms, New String() {"Primary"}) = "ID"
@@ -402,15 +403,15 @@ Public Class GRObjectCatRel
                     ParamsValue(prms, New String() {"I_GRObjectCatRel_IDGRARTICLE", "Field_1"}) = "IDGRARTICLE"
 
                     Return prms
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saErrorDescription
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     ' This returns this object's stored text (from a failed IsValid or Update),
                     ' not mData's.
                     Return mErrorDescription
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saOptimisticLocking
-                    ' Optimistic locking and validatable are always reported False, whatever mData
-                    ' holds.
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeAllowDelete
+                    ' Deleting and adding records are always reported as not allowed, whatever
+                    ' mData holds.
                     ISAFObject_Attributes = False
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.saValidatable
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeAllowAddNew
                     ISAFObject_Attributes = False
                 Case Else
                     ISAFObject_Attributes = mData.Attributes(index)

@@ -28,7 +28,7 @@ Public Class GRObjectCatRow
 
     ''' <summary>
     ''' Holds the detailed error from the last failed IsValid. A later successful check does not
-    ''' reset it. It is read back through Attributes(isafFIELD_DETAILED_ERROR).
+    ''' reset it. It is read back through Attributes(SAFObjectAttributeErrorDescription).
     ''' </summary>
     Private mErrorDescription As String = ""
 
@@ -51,7 +51,7 @@ Public Class GRObjectCatRow
         ' The modified bit is already cleared when the record is written, so the saved row never
         ' carries it.
         Update = mData.Update
-        If Not Update Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.isafFIELD_DETAILED_ERROR)
+        If Not Update Then mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
     End Function
 
 #End Region
@@ -426,7 +426,7 @@ Public Class GRObjectCatRow
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Overloads Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.safFindFirst) As Boolean Implements ISAFObject.Find
+    Private Overloads Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindDirectionAll) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
@@ -521,7 +521,7 @@ Public Class GRObjectCatRow
             Dim ret As Boolean = mData.IsValid()
             If Not ret Then
                 ' The detail is saved so callers can read it after IsValid returns False.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.isafFIELD_DETAILED_ERROR)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 Return False
             End If
             If mData.EOF Then
@@ -543,7 +543,7 @@ Public Class GRObjectCatRow
     Private Property Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
             Select Case index
-                Case ISAFObjectAttributeEnum.isafCLUSTERING_ATTRIBUTE
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeDefaultParams
                     ' Built new on each read. The clustered key is IDGRObjectCat, the primary key
                     ' is ID, DXCODE gets a unique index, and IDGRARTICLE gets an index.
                     Dim mClustering As SAFParamsTypeLib.ISAFParams = mSAFConnect.Parent.newISAFParams
@@ -553,7 +553,7 @@ Public Class GRObjectCatRow
                     SAFServFunctions.ParamsValue(mClustering, "U_GRObjectCatRow_DXCODE", "Field_1") = "DXCODE"
                     SAFServFunctions.ParamsValue(mClustering, "I_GRObjectCatRow_IDGRARTICLE", "Field_1") = "IDGRARTICLE"
                     Return mClustering
-                Case ISAFObjectAttributeEnum.isafMEMBER_QUERY_ATTRIBUTE
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeRelatedObjects
                     ' The bounds are upper limits, so this gives 4 rows and 3 columns. Each row
                     ' holds a dependent type, its column that points to this row's ID, and a flag.
                     ' Adding a dependent means raising the first bound.
@@ -579,13 +579,13 @@ Public Class GRObjectCatRow
                     mMemberQuery(3, 1) = "IDGROBJECTCATROW"
                     mMemberQuery(3, 2) = False
                     Return mMemberQuery
-                Case ISAFObjectAttributeEnum.isafFIELD_DETAILED_ERROR
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription
-                ' Both commit attributes always report False here and are never passed through to
-                ' mData.
-                Case ISAFObjectAttributeEnum.isafDXCOMMITABLE_ATTRIBUTE
-                    Return False ' not dxcommited
-                Case ISAFObjectAttributeEnum.isafCOMMITABLE_ATTRIBUTE
+                ' Deleting and adding records always report False here and are never passed
+                ' through to mData.
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeAllowDelete
+                    Return False
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeAllowAddNew
                     Return False
                 Case Else
                     Return mData.Attributes(index)

@@ -355,7 +355,7 @@ Public Class SAFDataObject
             Stand(mPos)
             Return True
         Catch ex As SqliteException
-            mAttributes(ISAFObjectAttributeEnum.SAFErrDesc) = ex.Message
+            mAttributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription) = ex.Message
             Return False
         End Try
     End Function
@@ -446,7 +446,7 @@ Public Class SAFDataObject
         Return Nothing
     End Function
 
-    Public Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = 0) As Boolean Implements ISAFObject.Find
+    Public Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindDirectionAll) As Boolean Implements ISAFObject.Find
         Throw New NotSupportedException("The stand-in data object has no Find: no job reaches it.")
     End Function
 

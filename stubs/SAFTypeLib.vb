@@ -18,21 +18,12 @@ Namespace Mellaria.SAF.SAFTypeLibNET
 
     Public Enum ISAFObjectAttributeEnum
         SAFObjectErrorSource = 0 : SAFObjectErrorDebugInfo = 0
-        sabEditMode = 3 : SAFR_omExclusive = 3 : SAFHasChanges = 3 : sofAttrEnableEvents = 3 : SAFErrorNumber = 3
-        SAFObjectAttributeAllowDelete = 3 : isafMustExecute = 3 : SAFObjectCanUpdate = 3 : saOptimisticLocking = 3
-        isafDXCOMMITABLE_ATTRIBUTE = 3
-        sabDeleteMode = 6 : SAFR_omReadOnly = 6 : SAFHasNoReference = 6 : sofAttrConfirmNew = 6 : SAFVirtualStruct = 6
-        SAFObjectAttributeAllowAddNew = 6 : isafItButsAlredyDone = 6 : SAFObjectCanDelete = 6 : saValidatable = 6
-        isafCOMMITABLE_ATTRIBUTE = 6
-        sofAttrRevision = 28 : SAFObjectAttributeAudits = 28 : isafType = 28
-        ISAFObjectAttributeEnum_ErrDescription = 37 : sabValidMessage = 37 : SAFR_omErrorDescription = 37
-        SAFErrDesc = 37 : sofAttrErrDescription = 37 : SAFErrorDescription = 37 : SAFObjectAttributeErrorDescription = 37
-        isafErrorDescription = 37 : SAFObjectErrorDescription = 37 : saErrorDescription = 37 : isafFIELD_DETAILED_ERROR = 37
-        sabLinks = 39 : SAFDetailReq = 39 : sofArrayAttr = 39 : SAFObjectAttributeRelatedObjects = 39
-        isafDependentObjects = 39 : isafMEMBER_QUERY_ATTRIBUTE = 39
-        sabDefaultIndex = 55 : SAFR_omFieldProperties = 55 : SAFClusterChildReq = 55 : sofClusteredAttr = 55
-        SAFCreateStructure = 55 : SAFObjectAttributeDefaultParams = 55 : isafClusteredIndexes = 55
-        SAFObjectLinksDefinition = 55 : saBaseSQL = 55 : isafCLUSTERING_ATTRIBUTE = 55
+        SAFObjectAttributeAllowDelete = 3
+        SAFObjectAttributeAllowAddNew = 6
+        SAFObjectAttributeAudits = 28
+        SAFObjectAttributeErrorDescription = 37
+        SAFObjectAttributeRelatedObjects = 39
+        SAFObjectAttributeDefaultParams = 55
         SAFMoveNext = 101
         SAFMovePrev = 102
         ISAFObjectAttributeEnum_LogMode = 1024
@@ -140,7 +131,7 @@ Namespace Mellaria.SAF.SAFTypeLibNET
     End Enum
 
     Public Enum SAFFindDirectionEnum
-        SAFFindAll = 0 : SAFFindDirectionAll = 0 : dfdFindFirst = 0 : findFirst = 0 : safFindFirst = 0 : sofFindStartFrom = 0
+        SAFFindDirectionAll = 0
     End Enum
 
     Public Enum SAFRecordSetType
@@ -226,7 +217,7 @@ Namespace Mellaria.SAF.SAFTypeLibNET
         Function NextRec() As Boolean
         ReadOnly Property Count As Integer
         Function Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean
-        Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = 0) As Boolean
+        Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindDirectionAll) As Boolean
         Function ChangeStructure(ByVal newFields As ISAFFields) As Boolean
         ReadOnly Property LinkProperty As ISAFProperty
         Function GetRows(Optional ByVal rows As Integer = -1, Optional ByVal start As Object = Nothing, Optional ByVal fields As Object = Nothing, Optional ByVal includeBookmarks As Boolean = True) As Object

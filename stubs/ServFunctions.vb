@@ -138,7 +138,7 @@ Namespace Mellaria.SAF.ServFunctions
         ''' <summary>The first field of a unique index whose values another row holds too; "" where none clashes.</summary>
         Public Function CheckUniqueFields(ByVal data As ISAFObject) As String
             Dim connect As SAFConnect = CType(data.SAFConnect, SAFConnect)
-            Dim indexes As SAFParams = CType(data.Parent.Attributes(ISAFObjectAttributeEnum.sabDefaultIndex), SAFParams)
+            Dim indexes As SAFParams = CType(data.Parent.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeDefaultParams), SAFParams)
             For Each index As SAFParams In indexes.Entries
                 If Not CBool(If(index.ParamsValue("Unique"), False)) Then Continue For
                 Dim sql As String = "SELECT COUNT(*) FROM " & data.Parent.SAFType & " WHERE ifnull(ID,0)<>@p0"

@@ -23,7 +23,7 @@ Public Class Host
         For i As Integer = 0 To fields.Length - 1 Step 2
             obj.Field(CStr(fields(i))) = fields(i + 1)
         Next
-        Assert.True(obj.Update(), CStr(obj.Attributes(ISAFObjectAttributeEnum.SAFErrDesc)))
+        Assert.True(obj.Update(), CStr(obj.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)))
         Return CInt(obj.Field("ID"))
     End Function
 

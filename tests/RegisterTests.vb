@@ -29,7 +29,7 @@ Public Class RegisterTests
         Dim category As ISAFObject = host.Open("GRObjectCat", "0=1")
         category.AddNew()
         Assert.False(category.Update())
-        Assert.Equal("CodeErr_MustHaveAValue", CStr(category.Attributes(ISAFObjectAttributeEnum.isafErrorDescription)))
+        Assert.Equal("CodeErr_MustHaveAValue", CStr(category.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)))
         category.Field("Code") = "C"
         Assert.True(category.Update())
 
@@ -37,7 +37,7 @@ Public Class RegisterTests
         category.AddNew()
         category.Field("Code") = "C"
         Assert.False(category.Update())
-        Assert.Equal("CODE", CStr(category.Attributes(ISAFObjectAttributeEnum.isafErrorDescription)))
+        Assert.Equal("CODE", CStr(category.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)))
         Assert.Equal(1, host.Scalar("SELECT COUNT(*) AS V FROM GRObjectCat"))
     End Sub
 
@@ -74,7 +74,7 @@ Public Class RegisterTests
             obj.Field(fields(i)) = fields(i + 1)
         Next
         Assert.False(obj.Update())
-        Assert.Contains("refused", CStr(obj.Attributes(ISAFObjectAttributeEnum.isafErrorDescription)))
+        Assert.Contains("refused", CStr(obj.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)))
     End Sub
 
     ''' <summary>AfterUpdate with an ID fills AmountRef in the reference currency; without one it recalculates nothing.</summary>

@@ -176,11 +176,11 @@ Public Class ReportTests
         report.AddNew()
         report.Field("EndPeriod") = #1/31/2026#
         Assert.False(report.Update())
-        Assert.Equal("BeginPeriodErr_MustHaveAValue", CStr(report.Attributes(ISAFObjectAttributeEnum.sofAttrErrDescription)))
+        Assert.Equal("BeginPeriodErr_MustHaveAValue", CStr(report.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)))
         report.Field("BeginPeriod") = #1/1/2026#
         report.Field("EndPeriod") = Nothing
         Assert.False(report.Update())
-        Assert.Equal("EndPeriodErr_MustHaveAValue", CStr(report.Attributes(ISAFObjectAttributeEnum.sofAttrErrDescription)))
+        Assert.Equal("EndPeriodErr_MustHaveAValue", CStr(report.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)))
         Assert.Equal(0, host.Scalar("SELECT COUNT(*) AS V FROM GPCReport"))
         report.Field("EndPeriod") = #1/31/2026#
         report.Field("IDGRObjectCat") = 0
