@@ -106,7 +106,7 @@ Public Class GDContract
 		Dim dPromptDate As Date
 
 		Dim sContractText As String
-		Dim sSDRowHeader As String
+		Dim sRowJoin As String
 
 		Dim iContractID As Integer
 		Dim iSDInvoiceID As Integer
@@ -126,18 +126,18 @@ Public Class GDContract
 		Dim oCont As ISAFObject
 		Dim oGPCReport As ISAFObject
 		Dim oDevRec As ISAFObject
-		Dim oCDevice As ISAFObject
+		Dim oSource As ISAFObject
 		Dim oSDTarget As ISAFObject
 		Dim oSDInvoice As ISAFObject
 		Dim eAnswer As MsgBoxResult
 		Dim SDTransfers() As String
 		Dim sFields() As String
 		Dim iSDTransfers As Integer
-		Dim sInvoiceRowDeviceNument As String
-		Dim sSDRowInfo As String
+		Dim sInvoiceRowFields As String
+		Dim sExistingDocFilter As String
 		Dim sRowFields As String
-		Dim sndsFields As String
-		Dim sDeviceNo As String
+		Dim sHeaderFields As String
+		Dim sFieldList As String
 		Dim sSQL As String
 		Dim rowSDInvoice As Integer
 		Dim sExplanationIN As String
@@ -219,15 +219,15 @@ Public Class GDContract
 
 		oDoc = oServer.newISAFParams()
 
-		Dim SDRequiredTransfers(0) As String
-		SDRequiredTransfers(0) = ""
+		Dim sObjectCatCodes(0) As String
+		sObjectCatCodes(0) = ""
 
 		oRS = oServer.InitObject("SELECT Code FROM GRObjectCat ORDER BY Code")
 
 		Do While Not oRS.EOF
 			If CStr(oRS.Field("Code")) <> "" Then
-				ReDim Preserve SDRequiredTransfers(UBound(SDRequiredTransfers) + 1)
-				SDRequiredTransfers(UBound(SDRequiredTransfers)) = oRS.Field("Code")
+				ReDim Preserve sObjectCatCodes(UBound(sObjectCatCodes) + 1)
+				sObjectCatCodes(UBound(sObjectCatCodes)) = oRS.Field("Code")
 			End If
 			oRS.NextRec()
 		Loop
@@ -286,7 +286,7 @@ Public Class GDContract
 		mSAFConnect.SetUserOption(mSAFConnect.UserID, "Services", "InvoiceExplanation", Trim(sExplanation))
 
 		sContractText = ""
-		sSDRowInfo = ""
+		sExistingDocFilter = ""
 		' Collects partner codes of selected contracts that already have an SDInvoice in the deal
 		' month. These are used to ask the user whether to recreate them.
 		oRS = mSAFConnect.Parent.InitObject("select C.Code" & vbCrLf & "from " & tmpTable & " T inner join SDInvoice D on T.ID=D.IDGDContract" & vbCrLf & "   inner join GRCompany C with (nolock) on C.ID=D.IDGRCompany" & vbCrLf &
@@ -314,7 +314,7 @@ Public Class GDContract
 				Else
 					' This fragment is appended to the WHERE clause of the contract query. It
 					' tests the whole billing period, not only the deal month.
-					sSDRowInfo = " AND NOT EXISTS (SELECT * FROM GDocument X WHERE D.ID=X.IDGDContract AND X.DealDate BETWEEN " & SQLDate(dBeginPeriod, False, False) & " AND " & SQLDate(dEndPeriod, False, False) & ")"
+					sExistingDocFilter = " AND NOT EXISTS (SELECT * FROM GDocument X WHERE D.ID=X.IDGDContract AND X.DealDate BETWEEN " & SQLDate(dBeginPeriod, False, False) & " AND " & SQLDate(dEndPeriod, False, False) & ")"
 				End If
 			End If
 		End If
@@ -348,52 +348,52 @@ Public Class GDContract
 		End With
 
 		ReDim sFields(-1)
-		sndsFields = ""
+		sHeaderFields = ""
 		sRowFields = ""
-		sInvoiceRowDeviceNument = ""
-		sSDRowHeader = ""
+		sInvoiceRowFields = ""
+		sRowJoin = ""
 
 		' HeaderU_Fields is a comma-separated list of header fields to copy from contract to
 		' invoice. A name is kept only if it exists on both GDContract and SDInvoice. sFields and
-		' iSDTransfers stay in step, and sndsFields adds ", D.<name>" to the contract select list.
-		sDeviceNo = CStr(mSAFConnect.GetOption(0, "GDContract.SDInvoice", "HeaderU_Fields", "", False))
-		If sDeviceNo <> "" Then
+		' iSDTransfers stay in step, and sHeaderFields adds ", D.<name>" to the contract select list.
+		sFieldList = CStr(mSAFConnect.GetOption(0, "GDContract.SDInvoice", "HeaderU_Fields", "", False))
+		If sFieldList <> "" Then
 
-			oCDevice = oServer.InitObject("GDContract", , "0=1")
+			oSource = oServer.InitObject("GDContract", , "0=1")
 			oSDTarget = oServer.InitObject("SDInvoice", , "0=1")
-			SDTransfers = Split(sDeviceNo, ",", , CompareMethod.Text)
+			SDTransfers = Split(sFieldList, ",", , CompareMethod.Text)
 
 			For i = 0 To UBound(SDTransfers)
-				If IsReference(oCDevice.Fields(Trim(SDTransfers(i)))) And IsReference(oSDTarget.Fields(Trim(SDTransfers(i)))) Then
+				If IsReference(oSource.Fields(Trim(SDTransfers(i)))) And IsReference(oSDTarget.Fields(Trim(SDTransfers(i)))) Then
 					ReDim Preserve sFields(iSDTransfers)
 					sFields(iSDTransfers) = Trim(SDTransfers(i))
-					sndsFields = sndsFields & ", D." & Trim(SDTransfers(i))
+					sHeaderFields = sHeaderFields & ", D." & Trim(SDTransfers(i))
 					iSDTransfers = iSDTransfers + 1
 				Else
 				End If
 			Next
 
-			oCDevice = Nothing
+			oSource = Nothing
 			oSDTarget = Nothing
 
 		End If
 
 		' RowU_Fields does the same for rows. The names go into the insert column list and the
 		' matching expressions go into the select list, so both strings must keep the same order.
-		sDeviceNo = CStr(mSAFConnect.GetOption(0, "GDContract.SDInvoice", "RowU_Fields", "", False))
-		If sDeviceNo <> "" Then
+		sFieldList = CStr(mSAFConnect.GetOption(0, "GDContract.SDInvoice", "RowU_Fields", "", False))
+		If sFieldList <> "" Then
 
-			oCDevice = oServer.InitObject("GDContractRow", , "0=1")
+			oSource = oServer.InitObject("GDContractRow", , "0=1")
 			oSDTarget = oServer.InitObject("SDInvoiceRow", , "0=1")
-			SDTransfers = Split(sDeviceNo, ",", , CompareMethod.Text)
+			SDTransfers = Split(sFieldList, ",", , CompareMethod.Text)
 
 			For i = 0 To UBound(SDTransfers)
-				If IsReference(oCDevice.Fields(Trim(SDTransfers(i)))) And IsReference(oSDTarget.Fields(Trim(SDTransfers(i)))) Then
-					sInvoiceRowDeviceNument = sInvoiceRowDeviceNument & ", " & Trim(SDTransfers(i))
+				If IsReference(oSource.Fields(Trim(SDTransfers(i)))) And IsReference(oSDTarget.Fields(Trim(SDTransfers(i)))) Then
+					sInvoiceRowFields = sInvoiceRowFields & ", " & Trim(SDTransfers(i))
 					' Long text columns are cast to nvarchar(2000) because the summarized insert
 					' also groups by these expressions, and SQL Server cannot group by text or
 					' ntext.
-					If oCDevice.Fields(Trim(SDTransfers(i))).FType = SAFDataType.SAFText Then
+					If oSource.Fields(Trim(SDTransfers(i))).FType = SAFDataType.SAFText Then
 						sRowFields = sRowFields & ", cast(CR." & Trim(SDTransfers(i)) & " as nvarchar(2000))"
 					Else
 						sRowFields = sRowFields & ", CR." & Trim(SDTransfers(i))
@@ -403,12 +403,12 @@ Public Class GDContract
 				End If
 			Next
 
-			oCDevice = Nothing
+			oSource = Nothing
 			oSDTarget = Nothing
 
 			' The CR join is added only when row fields exist, because only sRowFields refers to
 			' CR.
-			If sRowFields <> "" Then sSDRowHeader = "    left join GDContractRow CR with (nolock) on CR.ID=R.IDGDContractRow" & vbCrLf
+			If sRowFields <> "" Then sRowJoin = "    left join GDContractRow CR with (nolock) on CR.ID=R.IDGDContractRow" & vbCrLf
 
 		End If
 
@@ -427,7 +427,7 @@ Public Class GDContract
 		"   , D.IDGARegister1, D.IDGARegister2, D.IDGARegister3, D.IDGARegister4, D.IDGARegister5, D.IDGBRegister1, D.IDGBRegister2, D.IDGBRegister3, D.IDGBRegister4, D.IDGBRegister5" & vbCrLf & _
 		"   , (select max(X.ID) from SDInvoice X where D.ID=X.IDGDContract AND year(X.DealDate)=" & Year(dDealDate) & " and month(X.DealDate)=" & Month(dDealDate) & ") as InvoiceID" & vbCrLf & _
 		"   , (select top 1 X.ID from GRBankAccount X with (nolock) where C1.ID=X.IDGRCompany order by X.IsDefault desc, X.ShowInReport desc) as IDPartnerBAcc" & vbCrLf & _
-		sndsFields & vbCrLf & _
+		sHeaderFields & vbCrLf & _
 		"from GDContract D with (nolock) inner join " & tmpTable & " T on D.ID=T.ID" & vbCrLf & _
 		"   inner join GRCompany C1 with (nolock) on C1.ID=D.IDPartner" & vbCrLf & _
 		"   inner join GRCompany C2 with (nolock) on C2.ID=D.IDGRCompany" & vbCrLf & _
@@ -436,7 +436,7 @@ Public Class GDContract
 		"   left join (select IDGRTermPayment, min(ID) as PRowID from GRTermPaymentRow with (nolock) group by IDGRTermPayment) P2 on C1.IDGRTermPayment=P2.IDGRTermPayment" & vbCrLf & _
 		"   left join GRTermPaymentRow PR2 with (nolock) on P2.PRowID=PR2.ID" & vbCrLf & _
 		"where D.BeginDate<=" & SQLDate(dEndPeriod, False, True) & " AND (D.EndDate>=" & SQLDate(dBeginPeriod, False, True) & " or cast(D.EndDate as int)<2)" & vbCrLf & _
-		sSDRowInfo & vbCrLf & _
+		sExistingDocFilter & vbCrLf & _
 		"order by T.SortNo", , , , SAFRecordSetType.adInit)
 
 		If Not cCallBack Is Nothing Then cCallBack.Notify(1001, enuSAFNotifies.Process)
@@ -553,7 +553,7 @@ Public Class GDContract
 
 			' Copies the header fields chosen from HeaderU_Fields; the guard skips this when none
 			' were chosen.
-			If sndsFields <> "" Then
+			If sHeaderFields <> "" Then
 				For i = 0 To iSDTransfers - 1
 					row.let_Field(sFields(i), oCont.Field(sFields(i)))
 				Next
@@ -586,7 +586,7 @@ Public Class GDContract
 				"   , IDGRArticle, IDGRUnit, ArticleType, IDGRTax, Name" & vbCrLf &
 				"   , IDGRCompany, IDBRAccount, IDWorker, IDGRProject, IDGRDepartment, IDDRStore" & vbCrLf &
 				"   , IDGARegister1, IDGARegister2, IDGARegister3, IDGARegister4, IDGARegister5, IDGBRegister1, IDGBRegister2, IDGBRegister3, IDGBRegister4, IDGBRegister5" & vbCrLf &
-				sInvoiceRowDeviceNument &
+				sInvoiceRowFields &
 				")" & vbCrLf &
 				"select " & iSDInvoiceID & ", " & iSDInvoiceID & ", min(R1.SortNo)" & vbCrLf &
 				"   , sum(R.Quantity), sum(R.Quantity), sum(R.Amount), min(R.UnitPrice), min(R.UnitPrice)" & vbCrLf &
@@ -597,7 +597,7 @@ Public Class GDContract
 				"from GPCReportRow R with (nolock)" & vbCrLf &
 				"   left join GRArticle A with (nolock) on A.ID=R.IDGRArticle" & vbCrLf &
 				"   left join GDContractRow R1 with (nolock) on R1.ID=R.IDGDContractRow" & vbCrLf &
-				sSDRowHeader & _
+				sRowJoin & _
 				"where R.IDGPCReport=" & iGPCReportID & " and R.IDGDContract=" & oCont.Field("ID") & vbCrLf &
 				"group by R.IDGRArticle, R.IDGRUnit, A.ArticleType, R.IDGRTax, R.Name, isnull(R.IDBRAccount,A.IDRealAccount), R.IDWorker, R.IDGRProject, R.IDGRDepartment, R.IDDRStore" & vbCrLf &
 				", R.IDGARegister1, R.IDGARegister2, R.IDGARegister3, R.IDGARegister4, R.IDGARegister5, R.IDGBRegister1, R.IDGBRegister2, R.IDGBRegister3, R.IDGBRegister4, R.IDGBRegister5" & vbCrLf &
@@ -626,7 +626,7 @@ Public Class GDContract
 				"   , IDGRArticle, IDGRUnit, ArticleType, IDGRTax, Name, Explanation" & vbCrLf &
 				"   , IDGRCompany, IDBRAccount, IDWorker, IDGRProject, IDGRDepartment, IDDRStore" & vbCrLf &
 				"   , IDGARegister1, IDGARegister2, IDGARegister3, IDGARegister4, IDGARegister5, IDGBRegister1, IDGBRegister2, IDGBRegister3, IDGBRegister4, IDGBRegister5" & vbCrLf &
-				sInvoiceRowDeviceNument &
+				sInvoiceRowFields &
 				")" & vbCrLf &
 				"select " & iSDInvoiceID & ", " & iSDInvoiceID & ", R.IDGDContractRow, R1.SortNo" & vbCrLf &
 				"   , R.Quantity, R.Quantity, R.Amount, R.UnitPrice, R.UnitPrice" & vbCrLf &
@@ -637,7 +637,7 @@ Public Class GDContract
 				"from GPCReportRow R with (nolock)" & vbCrLf &
 				"   left join GRArticle A with (nolock) on A.ID=R.IDGRArticle" & vbCrLf &
 				"   left join GDContractRow R1 with (nolock) on R1.ID=R.IDGDContractRow" & vbCrLf &
-				sSDRowHeader & _
+				sRowJoin & _
 				"where R.IDGPCReport=" & iGPCReportID & " and R.IDGDContract=" & oCont.Field("ID") & vbCrLf &
 				"   and (R.Quantity<>0 or R.Amount<>0)", 5)
 
