@@ -729,13 +729,13 @@ Imports Mellaria.SAF.ServFunctions
     End Function
 
     '---------------------------------------------------------
-    Private Function _Delete() As Boolean Implements ISAFObject.Delete
-        _Delete = mData.Delete()
+    Private Function Delete() As Boolean Implements ISAFObject.Delete
+        Delete = mData.Delete()
     End Function
 
     '---------------------------------------------------------
-    Private Function _Move(ByVal off As Integer, Optional ByVal start As Object = Nothing) As Boolean Implements ISAFObject.Move
-        _Move = mData.Move(off, start)
+    Private Function Move(ByVal off As Integer, Optional ByVal start As Object = Nothing) As Boolean Implements ISAFObject.Move
+        Move = mData.Move(off, start)
     End Function
 
     '---------------------------------------------------------
@@ -800,7 +800,7 @@ Imports Mellaria.SAF.ServFunctions
     End Property
 
     '---------------------------------------------------------
-    Private Property ValueDefault(ByVal pIndex As String) As Object Implements ISAFObject.Field
+    Private Property Field(ByVal pIndex As String) As Object Implements ISAFObject.Field
         Get
             Return mData.Field(pIndex)
         End Get

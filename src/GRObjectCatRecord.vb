@@ -12,7 +12,7 @@ Imports Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum
 ''' <summary>
 ''' COM exposes this class only through ISAFObject, because ClassInterfaceType.None generates no
 ''' class interface. Nearly every member forwards to mData. Its own logic is in AfterUpdate,
-''' Execute, both Item properties, IsValid and the SAFConnect setter.
+''' Execute, Field, Attributes, IsValid and the SAFConnect setter.
 ''' </summary>
 <System.Runtime.InteropServices.ComVisible(True)> _
 <System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
@@ -397,12 +397,12 @@ Public Class GRObjectCatRecord
                 
     End Property
 
-    Private Property ISAFObject_Item(ByVal pIndex As String) As Object _
+    Private Property ISAFObject_Field(ByVal pIndex As String) As Object _
         Implements ISAFObject.Field
 
         Get
             
-            ISAFObject_Item = mData.Field(pIndex)
+            ISAFObject_Field = mData.Field(pIndex)
         
         End Get
 
@@ -530,7 +530,7 @@ Public Class GRObjectCatRecord
             If Not Val Then
             
                 ' The error attributes are read as one combined request and kept, so
-                ' Item(SAFObjectAttributeErrorDescription) can return them after this check. The text
+                ' Attributes(SAFObjectAttributeErrorDescription) can return them after this check. The text
                 ' is replaced only on the next failed check or Update and is never cleared on success.
                 mErrorDescription = mData.Attributes( _
                     SAFObjectAttributeErrorDescription + _
@@ -572,7 +572,7 @@ Public Class GRObjectCatRecord
     
     End Property
 
-    Private Property ISAFObject_Item(ByVal index As ISAFObjectAttributeEnum) As Object _
+    Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object _
         Implements ISAFObject.Attributes
             
         Get
@@ -594,25 +594,25 @@ Public Class GRObjectCatRecord
                     ParamsValue(oParams, "I_GRObjectCatRecord_IDGROBJECTCAT", _
                             "Field_1") = "IDGROBJECTCAT"
                     
-                    ISAFObject_Item = oParams
+                    ISAFObject_Attributes = oParams
 
             Case SAFObjectAttributeErrorDescription
                 
-                ISAFObject_Item = mErrorDescription
+                ISAFObject_Attributes = mErrorDescription
                 
             ' Deleting and adding records are always reported as not allowed here, whatever mData
             ' holds. Unlisted attributes fall through to mData.
             Case SAFObjectAttributeAllowDelete
                 
-                ISAFObject_Item = False
+                ISAFObject_Attributes = False
         
             Case SAFObjectAttributeAllowAddNew
                 
-                ISAFObject_Item = False
+                ISAFObject_Attributes = False
             
             Case Else
                 
-                    ISAFObject_Item = mData.Attributes(index)
+                    ISAFObject_Attributes = mData.Attributes(index)
             
             End Select
         

@@ -450,7 +450,7 @@ Public Class GRObjectCatRow
         End Get
     End Property
 
-    Private Property fld(ByVal pIndex As String) As Object Implements ISAFObject.Field
+    Private Property Field(ByVal pIndex As String) As Object Implements ISAFObject.Field
         Get
             Return mData.Field(pIndex)
         End Get
