@@ -454,7 +454,7 @@ ToFree:
 		Dim PosEnd As Integer
 		Dim NewS As String
 		Dim RS As SAFTypeLibNET.ISAFObject
-		Dim FirstTime As Boolean
+		Dim Retried As Boolean
 		Dim BasicObj As WinWrap.Basic.BasicNoUIObj = Nothing
 
 		S = ""
@@ -553,8 +553,8 @@ ToFree:
 				S = BasicObj.Evaluate("ScriptVal")
 				Exit Do
 			End If
-			If Not FirstTime AndAlso (BasicObj.Error.Description = "Expecting ','" OrElse BasicObj.Error.Description Like "*missing parameter*") AndAlso (InStr(NewS, "if(", CompareMethod.Text) > 0 OrElse InStr(NewS, "iif(", CompareMethod.Text) > 0) Then
-				FirstTime = True
+			If Not Retried AndAlso (BasicObj.Error.Description = "Expecting ','" OrElse BasicObj.Error.Description Like "*missing parameter*") AndAlso (InStr(NewS, "if(", CompareMethod.Text) > 0 OrElse InStr(NewS, "iif(", CompareMethod.Text) > 0) Then
+				Retried = True
 				NewS = Replace(NewS, ";", ",")
 			Else
 				Exit Do
