@@ -813,13 +813,8 @@ Public Class GPCReportRow
     End Function
     
     Private Function AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim lAddNew As Boolean
         'NO Override
-        lAddNew = mData.AddNew()
-        
-        
-        
-        Return lAddNew
+        Return mData.AddNew()
     End Function
     
     Private Function Update() As Boolean Implements ISAFObject.Update

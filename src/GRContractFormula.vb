@@ -22,11 +22,7 @@ Public Class GRContractFormula
         Get
 
             ' Always True. No field checks happen at this level.
-            Dim res As Boolean
-
-            res = True
-
-            Return res
+            Return True
 
         End Get
 

@@ -57,10 +57,6 @@ Imports Mellaria.SAF.SAFParamsTypeLib
 
         End If
 
-        Dim tmpName As String
-
-        tmpName = name
-
         ' pID is always passed as 0 here, because any ID has already been put into params.
         Return mData.Execute(name, params, 0)
 
@@ -214,9 +210,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         Return mData.Init()
     End Function
     Private Function ISAFObject_AddNew() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.AddNew
-        Dim lRetVal As Boolean
-        lRetVal = mData.AddNew()
-        Return lRetVal
+        Return mData.AddNew()
     End Function
     Private Function ISAFObject_Update() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Update
         Dim errtext As String
