@@ -373,24 +373,24 @@ Public Class GDContractDevice
                 ' A fresh params set is built on every read. "ID" is both the clustered and the
                 ' primary key, and there is one single-field index per foreign key.
                 Case ISAFObjectAttributeEnum.SAFObjectAttributeDefaultParams
-                    Dim aa As Mellaria.SAF.SAFParamsTypeLib.ISAFParams = mSAFConnect.Parent.newISAFParams
-                    ServFunctions.SAFServFunctions.ParamsValue(aa, "Clustered") = "ID"
-                    ServFunctions.SAFServFunctions.ParamsValue(aa, "Primary") = "ID"
-                    ServFunctions.SAFServFunctions.ParamsValue(aa, "I_GDContractDevice_IDGDCONTRACT", "Field_1") = "IDGDCONTRACT"
-                    ServFunctions.SAFServFunctions.ParamsValue(aa, "I_GDContractDevice_IDGRDEVICETYPE", "Field_1") = "IDGRDEVICETYPE"
-                    Return aa
+                    Dim lIndexes As Mellaria.SAF.SAFParamsTypeLib.ISAFParams = mSAFConnect.Parent.newISAFParams
+                    ServFunctions.SAFServFunctions.ParamsValue(lIndexes, "Clustered") = "ID"
+                    ServFunctions.SAFServFunctions.ParamsValue(lIndexes, "Primary") = "ID"
+                    ServFunctions.SAFServFunctions.ParamsValue(lIndexes, "I_GDContractDevice_IDGDCONTRACT", "Field_1") = "IDGDCONTRACT"
+                    ServFunctions.SAFServFunctions.ParamsValue(lIndexes, "I_GDContractDevice_IDGRDEVICETYPE", "Field_1") = "IDGRDEVICETYPE"
+                    Return lIndexes
                 Case ISAFObjectAttributeEnum.SAFObjectAttributeRelatedObjects
                     ' This is a 2x3 Object array with bounds 0..1 and 0..2. Each row holds a
                     ' linked type, its key column that refers back to this object, and a flag.
                     ' Adding a link means enlarging the first bound.
-                    Dim aa(1, 2)
-                    aa(0, 0) = "GDContractRecord"
-                    aa(0, 1) = "IDGDCONTRACTDEVICE"
-                    aa(0, 2) = False
-                    aa(1, 0) = "GDContractRow"
-                    aa(1, 1) = "IDGDCONTRACTDEVICE"
-                    aa(1, 2) = True
-                    Return aa
+                    Dim lRelated(1, 2)
+                    lRelated(0, 0) = "GDContractRecord"
+                    lRelated(0, 1) = "IDGDCONTRACTDEVICE"
+                    lRelated(0, 2) = False
+                    lRelated(1, 0) = "GDContractRow"
+                    lRelated(1, 1) = "IDGDCONTRACTDEVICE"
+                    lRelated(1, 2) = True
+                    Return lRelated
                 Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription
                 ' Deleting and adding records always read as not allowed here, whatever mData

@@ -40,11 +40,10 @@ Public Class GRObjectCatRow
         ' A field holding Nothing also compares equal to "" here, so a null code is replaced as
         ' well.
         If mData.Field("DXCode") = "" Then
-            Dim Arge As New Guid
             ' NewGuid is shared and returns a fresh value on every call. The 36-character text
             ' fits DXCODE's size of 127, and a new value per row keeps the unique DXCODE index
             ' satisfied.
-            mData.Field("DXCode") = Arge.NewGuid().ToString
+            mData.Field("DXCode") = Guid.NewGuid().ToString
         End If
         'SYS_FLAGS
         mData.Field("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)    'Reset the modified bit
@@ -466,9 +465,9 @@ Public Class GRObjectCatRow
                     ' This attribute is switched on before the linked write, and nothing in this
                     ' class switches it off.
                     mData.Attributes(ISAFObjectAttributeEnum.isafFIELD_ATTRIBUTE) = True
-                    Dim pItems As Integer = InStr(1, pIndex, ".")
-                    Dim pObject As SAFTypeLibNET.ISAFObject = mData.Field(Left(pIndex, pItems - 1))
-                    pObject.Field(Mid(pIndex, pItems + 1)) = Value
+                    Dim lDot As Integer = InStr(1, pIndex, ".")
+                    Dim pObject As SAFTypeLibNET.ISAFObject = mData.Field(Left(pIndex, lDot - 1))
+                    pObject.Field(Mid(pIndex, lDot + 1)) = Value
                 Else
                     mData.Field(pIndex) = Value
                 End If
