@@ -1864,7 +1864,7 @@ CleanUp:
 			If IsReference(value) AndAlso Not TypeOf value Is String Then
 				mData.Field(pIndex) = value
 			ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-				mData.let_Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_LogMode, True)
+				mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeForceQuery, True)
 				Dim i As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
 				Dim oSubObject As ISAFObject = mData.Field(Left(pIndex, i - 1))
 				oSubObject.Field(Mid(pIndex, i + 1)) = value

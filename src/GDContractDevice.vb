@@ -283,9 +283,9 @@ Public Class GDContractDevice
                 mData.Field(pIndex) = nValue
 
             ElseIf InStr(1, pIndex, ".") > 0 Then
-                ' sabLocal is switched on for this object before the linked field is written. It
+                ' ForceQuery is switched on for this object before the linked field is written. It
                 ' is not switched back here.
-                mData.let_Attributes(ISAFObjectAttributeEnum.sabLocal, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeForceQuery, True)
                 Dim i As Integer = InStr(1, pIndex, ".")
                 With CType(mData.Field(Left(pIndex, i - 1)), ISAFObject)
                     .Field(Mid(pIndex, i + 1)) = nValue

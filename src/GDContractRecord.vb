@@ -246,9 +246,9 @@ End Function
             If IsReference(value) AndAlso Not TypeOf value Is String Then
                 mData.Field(pIndex) = value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                ' Nested access is switched on before the linked object is read through the first
+                ' ForceQuery is switched on before the linked object is read through the first
                 ' part of the name.
-                mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFR_omNestedAllow) = True
+                mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeForceQuery) = True
                 ' The split is at the first dot only. For "A.B.C", field "A" is read and "B.C" is
                 ' passed on to that object's own Field setter.
                 Dim p As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)

@@ -808,7 +808,7 @@ Imports Mellaria.SAF.ServFunctions
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Field(pIndex) = Value
             ElseIf (InStr(1, pIndex, ".", CompareMethod.Binary) > 0) Then
-                mData.Attributes(ISAFObjectAttributeEnum.SAFObjectRef + ISAFObjectAttributeEnum.SAFObjectForce + ISAFObjectAttributeEnum.SAFObjectDefault) = True
+                mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeForceQuery) = True
                 Dim p As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                 Dim ob As ISAFObject = mData.Field(Left(pIndex, p - 1))
                 ob.Field(Mid(pIndex, p + 1)) = Value

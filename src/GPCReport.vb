@@ -918,7 +918,7 @@ ExFunc:
 			If IsReference(Value) AndAlso Not TypeOf Value Is String Then
 				mData.Field(pIndex) = Value
 			ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-				mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sofAttrSupressEvents, True)
+				mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeForceQuery, True)
 				Dim PNT As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
 				Dim RS As SAFTypeLibNET.ISAFObject = mData.Field(Left(pIndex, PNT - 1))
 				RS.Field(Mid(pIndex, PNT + 1)) = Value

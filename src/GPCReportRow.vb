@@ -917,11 +917,9 @@ Public Class GPCReportRow
             ' first dot splits, so any further dots are left to the linked object's own Field
             ' setter.
             If InStr(1,pIndex,".") > 0 Then
-                ' Before the linked object is reached, the data object is marked linkable,
-                ' updatable and proxy, with the three flags combined into one index value.
-                mData.let_Attributes(ISAFObjectAttributeEnum.SAFLinkable Or _
-                                     ISAFObjectAttributeEnum.SAFUpdatable Or _
-                                     ISAFObjectAttributeEnum.SAFProxy, True)
+                ' Before the linked object is reached, ForceQuery is switched on for the data
+                ' object.
+                mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeForceQuery, True)
                 Dim lIndex As Integer = InStr(1,pIndex,".")
                 ' The part before the dot must name a SAFLink field defined in InitFields,
                 ' because the cast to ISAFObject fails for a plain column.

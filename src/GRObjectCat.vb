@@ -330,7 +330,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
                     ' For those below, it is required that LinkXXX make them working
                     ' Object in memory that need to be opened
                     ' before to give values
-                    mData.Attributes(ISAFObjectAttributeEnum.isafAlreadySACompliant) = True
+                    mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeForceQuery) = True
                     Dim point As Integer
                     Dim tmpObj As ISAFObject
                     point = InStr(1, pIndex, ".")

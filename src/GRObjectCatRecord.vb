@@ -421,9 +421,8 @@ Public Class GRObjectCatRecord
                 ' object held in field "A".
                 If InStr(1, pIndex, ".") > 0 Then
                 
-                    ' Path reading and writing are switched on for mData here and stay on after
-                    ' this call.
-                    mData.Attributes(SAFObjectPathReading Or SAFObjectPathWriting) = True
+                    ' ForceQuery is switched on for mData here and stays on after this call.
+                    mData.Attributes(SAFObjectAttributeForceQuery) = True
                     
                     Dim i As Integer
                     

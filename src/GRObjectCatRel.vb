@@ -304,9 +304,9 @@ Public Class GRObjectCatRel
             Else
                 'Check if expanding path
                 If InStr(1, pIndex, ".") > 0 Then
-                    ' saExpandPath is turned on so the linked object field can be read as an
+                    ' ForceQuery is turned on so the linked object field can be read as an
                     ' object here.
-                    mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saExpandPath, True)
+                    mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeForceQuery, True)
                     Dim p As Integer, obj As ISAFObject
                     p = InStr(1, pIndex, ".")
                     obj = mData.Field(Left(pIndex, p - 1))

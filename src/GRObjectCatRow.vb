@@ -464,7 +464,7 @@ Public Class GRObjectCatRow
                 If InStr(1, pIndex, ".") > 0 Then
                     ' This attribute is switched on before the linked write, and nothing in this
                     ' class switches it off.
-                    mData.Attributes(ISAFObjectAttributeEnum.isafFIELD_ATTRIBUTE) = True
+                    mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeForceQuery) = True
                     Dim lDot As Integer = InStr(1, pIndex, ".")
                     Dim pObject As SAFTypeLibNET.ISAFObject = mData.Field(Left(pIndex, lDot - 1))
                     pObject.Field(Mid(pIndex, lDot + 1)) = Value

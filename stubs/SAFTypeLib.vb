@@ -26,24 +26,9 @@ Namespace Mellaria.SAF.SAFTypeLibNET
         SAFObjectAttributeDefaultParams = 55
         SAFMoveNext = 101
         SAFMovePrev = 102
-        ISAFObjectAttributeEnum_LogMode = 1024
-        sabLocal = 2048
-        SAFR_omNestedAllow = 4096
-        SAFObjectRef = 8192
-        SAFObjectForce = 16384
-        SAFObjectDefault = 32768
         SAFSingletonReq = 65536
-        sofAttrSupressEvents = 131072
-        SAFLinkable = 262144
-        SAFUpdatable = 524288
-        SAFProxy = 1048576
         SAFObjectAttributeForceQuery = 2097152
         isafObjectProcessInProgress = 4194304
-        isafAlreadySACompliant = 8388608
-        saExpandPath = 16777216
-        isafFIELD_ATTRIBUTE = 33554432
-        SAFObjectPathReading = 67108864
-        SAFObjectPathWriting = 134217728
     End Enum
 
     Public Enum ISAFFieldAttributeEnum
