@@ -873,7 +873,7 @@ CleanUp:
 
 	''' <summary>
 	''' Defines the GDContract columns, key and indexes, and the link fields to related objects. The
-	''' fields with itPrimary or itDuplicated must stay in step with the index list in Attributes.
+	''' fields with SAFPrimaryKeyIndex or SAFNormalIndex must stay in step with the index list in Attributes.
 	''' </summary>
 	Private Sub InitFields()
 		Dim oFields As ISAFFields
@@ -889,7 +889,7 @@ CleanUp:
 			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Key) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
-			.IndexType = IndexTypeEnum.itPrimary
+			.IndexType = IndexTypeEnum.SAFPrimaryKeyIndex
 		End With
 		oFields.Add(oField)
 
@@ -1112,7 +1112,7 @@ CleanUp:
 			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
-			.IndexType = IndexTypeEnum.itDuplicated
+			.IndexType = IndexTypeEnum.SAFNormalIndex
 		End With
 		oFields.Add(oField)
 
@@ -1176,7 +1176,7 @@ CleanUp:
 			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
-			.IndexType = IndexTypeEnum.itDuplicated
+			.IndexType = IndexTypeEnum.SAFNormalIndex
 		End With
 		oFields.Add(oField)
 
@@ -1186,7 +1186,7 @@ CleanUp:
 			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
-			.IndexType = IndexTypeEnum.itDuplicated
+			.IndexType = IndexTypeEnum.SAFNormalIndex
 		End With
 		oFields.Add(oField)
 
@@ -1196,7 +1196,7 @@ CleanUp:
 			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
-			.IndexType = IndexTypeEnum.itDuplicated
+			.IndexType = IndexTypeEnum.SAFNormalIndex
 		End With
 		oFields.Add(oField)
 
@@ -1224,7 +1224,7 @@ CleanUp:
 			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
-			.IndexType = IndexTypeEnum.itDuplicated
+			.IndexType = IndexTypeEnum.SAFNormalIndex
 		End With
 		oFields.Add(oField)
 
@@ -1234,7 +1234,7 @@ CleanUp:
 			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
-			.IndexType = IndexTypeEnum.itDuplicated
+			.IndexType = IndexTypeEnum.SAFNormalIndex
 		End With
 		oFields.Add(oField)
 
@@ -1244,7 +1244,7 @@ CleanUp:
 			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
-			.IndexType = IndexTypeEnum.itDuplicated
+			.IndexType = IndexTypeEnum.SAFNormalIndex
 		End With
 		oFields.Add(oField)
 
@@ -1254,7 +1254,7 @@ CleanUp:
 			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
-			.IndexType = IndexTypeEnum.itDuplicated
+			.IndexType = IndexTypeEnum.SAFNormalIndex
 		End With
 		oFields.Add(oField)
 
@@ -1264,7 +1264,7 @@ CleanUp:
 			.FType = SAFDataType.SAFInteger
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_MustEnter) = True
 			.Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_Protected) = True
-			.IndexType = IndexTypeEnum.itDuplicated
+			.IndexType = IndexTypeEnum.SAFNormalIndex
 		End With
 		oFields.Add(oField)
 
@@ -1946,9 +1946,9 @@ CleanUp:
 	Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
 		Get
 			Select Case index
-				' Index definitions. These must match the itPrimary and itDuplicated fields set in
-				' InitFields.
-				Case 55
+				' Index definitions. These must match the SAFPrimaryKeyIndex and SAFNormalIndex
+				' fields set in InitFields.
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeDefaultParams
 					Dim oParams As ISAFParams = mSAFConnect.Parent.newISAFParams()
 					ParamsValue(oParams, "Clustered") = "ID"
 					ParamsValue(oParams, "Primary") = "ID"
@@ -1963,7 +1963,7 @@ CleanUp:
 					ParamsValue(oParams, "I_GDContract_IDGROBJECTCAT", "Field_1") = "IDGROBJECTCAT"
 					Return oParams
 				' Related tables as rows of (table, foreign key column, flag).
-				Case 39
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeRelatedObjects
 					Dim aRelTables(,) As Object
 					ReDim aRelTables(6, 2)
 					aRelTables(0, 0) = "SAFBTransaction"
@@ -1988,13 +1988,13 @@ CleanUp:
 					aRelTables(6, 1) = "IDGDCONTRACT"
 					aRelTables(6, 2) = False
 					Return aRelTables
-				Case 37
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
 					Return mErrorDescription
-				Case 3
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeAllowDelete
 					Return False
-				Case 6
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeAllowAddNew
 					Return False
-				Case 28
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeAudits
 					Return 7
 				Case Else
 					Return mData.Attributes(index)

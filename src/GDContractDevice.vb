@@ -36,7 +36,7 @@ Public Class GDContractDevice
                 .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.sadsaIsID) = True
                 .Attributes(ISAFFieldAttributeEnum.sadsaReadOnly) = True
-                .IndexType = Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum.ascIndex
+                .IndexType = Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum.SAFPrimaryKeyIndex
             End With
             .Add(lField)
             lField = .newField
@@ -101,7 +101,7 @@ Public Class GDContractDevice
                 .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.sadsaReadOnly) = True
                 .Attributes(ISAFFieldAttributeEnum.sadsaIsMandatory) = True
-                .IndexType = Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum.cndxIndex
+                .IndexType = Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum.SAFNormalIndex
             End With
             .Add(lField)
             lField = .newField
@@ -110,7 +110,7 @@ Public Class GDContractDevice
                 .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.sadsaReadOnly) = True
                 .Attributes(ISAFFieldAttributeEnum.sadsaIsMandatory) = True
-                .IndexType = Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum.cndxIndex
+                .IndexType = Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum.SAFNormalIndex
             End With
             .Add(lField)
             lField = .newField

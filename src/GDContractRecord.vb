@@ -61,7 +61,7 @@ End Function
                 .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdReadOnly) = True
-                .IndexType = IndexTypeEnum.SAFR_itUnique
+                .IndexType = IndexTypeEnum.SAFPrimaryKeyIndex
             End With
             .Add(field)
             field = .newField
@@ -128,7 +128,7 @@ End Function
                 .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdReadOnly) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdStored) = True
-                .IndexType = IndexTypeEnum.SAFR_itNonUnique
+                .IndexType = IndexTypeEnum.SAFNormalIndex
             End With
             .Add(field)
             field = .newField
@@ -137,7 +137,7 @@ End Function
                 .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdReadOnly) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFR_fdStored) = True
-                .IndexType = IndexTypeEnum.SAFR_itNonUnique
+                .IndexType = IndexTypeEnum.SAFNormalIndex
             End With
             .Add(field)
             field = .newField

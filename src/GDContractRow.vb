@@ -55,7 +55,7 @@ Imports Mellaria.SAF.ServFunctions
                 .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFAutoInc) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
-                .IndexType = IndexTypeEnum.SAFPrimary
+                .IndexType = IndexTypeEnum.SAFPrimaryKeyIndex
             End With
             .Add(lNewField)
 
@@ -276,7 +276,7 @@ Imports Mellaria.SAF.ServFunctions
                 .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
-                .IndexType = IndexTypeEnum.SAFSecundary
+                .IndexType = IndexTypeEnum.SAFNormalIndex
             End With
             .Add(lNewField)
 
@@ -286,7 +286,7 @@ Imports Mellaria.SAF.ServFunctions
                 .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
-                .IndexType = IndexTypeEnum.SAFSecundary
+                .IndexType = IndexTypeEnum.SAFNormalIndex
             End With
             .Add(lNewField)
 
@@ -305,7 +305,7 @@ Imports Mellaria.SAF.ServFunctions
                 .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
-                .IndexType = IndexTypeEnum.SAFSecundary
+                .IndexType = IndexTypeEnum.SAFNormalIndex
             End With
             .Add(lNewField)
 
@@ -315,7 +315,7 @@ Imports Mellaria.SAF.ServFunctions
                 .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
-                .IndexType = IndexTypeEnum.SAFSecundary
+                .IndexType = IndexTypeEnum.SAFNormalIndex
             End With
             .Add(lNewField)
 
@@ -343,7 +343,7 @@ Imports Mellaria.SAF.ServFunctions
                 .FType = SAFDataType.SAFInteger
                 .Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFHidden) = True
-                .IndexType = IndexTypeEnum.SAFSecundary
+                .IndexType = IndexTypeEnum.SAFNormalIndex
             End With
             .Add(lNewField)
 

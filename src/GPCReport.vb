@@ -600,7 +600,7 @@ ExFunc:
 				.FType = SAFTypeLibNET.SAFDataType.SAFInteger
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldNotNull) = True
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldMandatory) = True
-				.IndexType = SAFTypeLibNET.IndexTypeEnum.sofUniqueIndex
+				.IndexType = SAFTypeLibNET.IndexTypeEnum.SAFPrimaryKeyIndex
 			End With
 			.Add(f)
 			f = .newField
@@ -753,7 +753,7 @@ ExFunc:
 				.FType = SAFTypeLibNET.SAFDataType.SAFInteger
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldMandatory) = True
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldHidden) = True
-				.IndexType = SAFTypeLibNET.IndexTypeEnum.sofNonUniqueIndex
+				.IndexType = SAFTypeLibNET.IndexTypeEnum.SAFNormalIndex
 			End With
 			.Add(f)
 			f = .newField
@@ -762,7 +762,7 @@ ExFunc:
 				.FType = SAFTypeLibNET.SAFDataType.SAFInteger
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldMandatory) = True
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldHidden) = True
-				.IndexType = SAFTypeLibNET.IndexTypeEnum.sofNonUniqueIndex
+				.IndexType = SAFTypeLibNET.IndexTypeEnum.SAFNormalIndex
 			End With
 			.Add(f)
 			f = .newField
@@ -771,7 +771,7 @@ ExFunc:
 				.FType = SAFTypeLibNET.SAFDataType.SAFInteger
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldMandatory) = True
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sofFldHidden) = True
-				.IndexType = SAFTypeLibNET.IndexTypeEnum.sofNonUniqueIndex
+				.IndexType = SAFTypeLibNET.IndexTypeEnum.SAFNormalIndex
 			End With
 			.Add(f)
 			f = .newField

@@ -161,14 +161,14 @@ Public Class GPCReportRow
         
         'IDGPCREPORT
         lField = lFields.newField()
-        ' Every foreign key ID is not null. Only the ones given SAFForeignKeyIndex also appear in
+        ' Every foreign key ID is not null. Only the ones given SAFNormalIndex also appear in
         ' the index list under SAFObjectAttributeDefaultParams.
         With lField
             .Name = "IDGPCREPORT"
             .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
-            .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
+            .IndexType = IndexTypeEnum.SAFNormalIndex        
         End With
         lFields.Add(lField)
 
@@ -322,7 +322,7 @@ Public Class GPCReportRow
             .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
-            .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
+            .IndexType = IndexTypeEnum.SAFNormalIndex        
         End With
         lFields.Add(lField)
 
@@ -333,7 +333,7 @@ Public Class GPCReportRow
             .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
-            .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
+            .IndexType = IndexTypeEnum.SAFNormalIndex        
         End With
         lFields.Add(lField)
 
@@ -344,7 +344,7 @@ Public Class GPCReportRow
             .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
-            .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
+            .IndexType = IndexTypeEnum.SAFNormalIndex        
         End With
         lFields.Add(lField)
 
@@ -355,7 +355,7 @@ Public Class GPCReportRow
             .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
-            .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
+            .IndexType = IndexTypeEnum.SAFNormalIndex        
         End With
         lFields.Add(lField)
 
@@ -377,7 +377,7 @@ Public Class GPCReportRow
             .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
-            .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
+            .IndexType = IndexTypeEnum.SAFNormalIndex        
         End With
         lFields.Add(lField)
 
@@ -388,7 +388,7 @@ Public Class GPCReportRow
             .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
-            .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
+            .IndexType = IndexTypeEnum.SAFNormalIndex        
         End With
         lFields.Add(lField)
 
@@ -399,7 +399,7 @@ Public Class GPCReportRow
             .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
-            .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
+            .IndexType = IndexTypeEnum.SAFNormalIndex        
         End With
         lFields.Add(lField)
 
@@ -410,7 +410,7 @@ Public Class GPCReportRow
             .FType = SAFDataType.SAFInteger
             .attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
             .attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
-            .IndexType = IndexTypeEnum.SAFForeignKeyIndex        
+            .IndexType = IndexTypeEnum.SAFNormalIndex        
         End With
         lFields.Add(lField)
 

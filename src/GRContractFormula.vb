@@ -71,7 +71,7 @@ Public Class GRContractFormula
             .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeNotNull) = True
             ' ID is the key, not null and uniquely indexed.
-            .IndexType = IndexTypeEnum.SAFUniqueIndex
+            .IndexType = IndexTypeEnum.SAFPrimaryKeyIndex
 
         End With
         Fields.Add(Field)

@@ -81,7 +81,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
             .FType = SAFDataType.SAFInteger
             .Attributes(ISAFFieldAttributeEnum.isafFldOrigin) = True
             .Attributes(ISAFFieldAttributeEnum.isafFldSystem) = True
-            .IndexType = 2
+            .IndexType = IndexTypeEnum.SAFPrimaryKeyIndex
         End With
         Fields.Add(Field)
 
@@ -127,7 +127,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.isafFldMustEnter) = True
             .Attributes(ISAFFieldAttributeEnum.isafFldDirtyRead) = True
-            .IndexType = 3
+            .IndexType = IndexTypeEnum.SAFNormalIndex
         End With
         Fields.Add(Field)
 
@@ -146,7 +146,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
             .Size = 127
             .Attributes(ISAFFieldAttributeEnum.isafFldMustEnter) = True
             .Attributes(ISAFFieldAttributeEnum.isafFldDirtyRead) = True
-            .IndexType = 3
+            .IndexType = IndexTypeEnum.SAFNormalIndex
         End With
         Fields.Add(Field)
 
@@ -404,7 +404,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
                     'Clustered index
                     Dim param As ISAFParams
                     ' The unique indexes on DXCODE and CODE match the fields declared with
-                    ' IndexType 3 in InitFields, and ID (IndexType 2) is primary and clustered.
+                    ' SAFNormalIndex in InitFields, and ID (SAFPrimaryKeyIndex) is primary and clustered.
                     ' Keep both places in step when adding or renaming a unique field.
                     param = mSAFConnect.Parent.newISAFParams
                     param.ParamsValue("Clustered") = "ID"

@@ -96,7 +96,7 @@ Public Class GRObjectCatRecord
                 .Attributes(SAFIsKey) = True
                 ' ID is the only field with a unique index. The two parent-ID fields use
                 ' non-unique indexes, so many records can share one category row or category.
-                .IndexType = SAFUnique
+                .IndexType = SAFPrimaryKeyIndex
             End With
             
             Call .Add(f)
@@ -191,7 +191,7 @@ Public Class GRObjectCatRecord
                 .FType = SAFFloat
                 .Attributes(SAFMandatory) = True
                 .Attributes(SAFIsKey) = True
-                .IndexType = SAFNoUnique
+                .IndexType = SAFNormalIndex
             End With
             
             Call .Add(f)
@@ -203,7 +203,7 @@ Public Class GRObjectCatRecord
                 .FType = SAFFloat
                 .Attributes(SAFMandatory) = True
                 .Attributes(SAFIsKey) = True
-                .IndexType = SAFNoUnique
+                .IndexType = SAFNormalIndex
             End With
             
             Call .Add(f)

@@ -48,7 +48,7 @@ Public Class GRObjectCatRel
                 ' the two must agree.
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saAutoGenerateValue) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saKey) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.Clustered
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFPrimaryKeyIndex
             End With
             .Add(field)
 
@@ -89,9 +89,9 @@ Public Class GRObjectCatRel
                 .FType = SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saEditableNew) = True
-                ' Each NonClustered column here needs a matching I_GRObjectCatRel_ entry in the
+                ' Each SAFNormalIndex column here needs a matching I_GRObjectCatRel_ entry in the
                 ' SAFObjectAttributeDefaultParams attribute.
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.NonClustered
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFNormalIndex
             End With
             .Add(field)
 
@@ -101,7 +101,7 @@ Public Class GRObjectCatRel
                 .FType = SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saEditableNew) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.NonClustered
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFNormalIndex
             End With
             .Add(field)
 
@@ -111,7 +111,7 @@ Public Class GRObjectCatRel
                 .FType = SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saEditableNew) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.NonClustered
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFNormalIndex
             End With
             .Add(field)
 
@@ -121,7 +121,7 @@ Public Class GRObjectCatRel
                 .FType = SAFTypeLibNET.SAFDataType.SAFInteger
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.saEditableNew) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.NonClustered
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFNormalIndex
             End With
             .Add(field)
 

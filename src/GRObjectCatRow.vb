@@ -109,7 +109,7 @@ Public Class GRObjectCatRow
             .FType = SAFTypeLibNET.SAFDataType.SAFInteger
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.isafPrimaryKey) = True
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.isafQUnique) = True
-            .IndexType = IndexTypeEnum.indexTypeIntClustered
+            .IndexType = IndexTypeEnum.SAFPrimaryKeyIndex
         End With
         ' add the field to the collection
         ' NOTE: you can now reuse the same variable if you don't need it elsewhere
@@ -161,7 +161,7 @@ Public Class GRObjectCatRow
             .Attributes(ISAFFieldAttributeEnum.isafUpdatable) = True
             ' The unique index is why Update fills DXCODE before saving. It matches the unique
             ' U_GRObjectCatRow_DXCODE entry in the clustering attributes.
-            .IndexType = IndexTypeEnum.indexTypeTextUnique
+            .IndexType = IndexTypeEnum.SAFUniqueIndex
         End With
         mFields.Add(mField)
 

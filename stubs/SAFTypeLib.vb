@@ -85,26 +85,9 @@ Namespace Mellaria.SAF.SAFTypeLibNET
     End Enum
 
     Public Enum IndexTypeEnum
-        Clustered = 1
-        NonClustered
-        SAFForeignKeyIndex
-        SAFNormalIndex
-        SAFPrimary
-        SAFPrimaryKeyIndex
-        SAFR_itNonUnique
-        SAFR_itUnique
-        SAFSecundary
-        SAFUniqueIndex
-        ascIndex
-        cndxIndex
-        indexTypeIntClustered
-        indexTypeTextUnique
-        itDuplicated
-        itPrimary
-        sofNonUniqueIndex
-        sofUniqueIndex
-        SAFNoUnique
-        SAFUnique
+        SAFUniqueIndex = 1
+        SAFPrimaryKeyIndex = 2
+        SAFNormalIndex = 3
     End Enum
 
     Public Enum LinkAttributeEnum
