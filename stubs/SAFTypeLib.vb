@@ -84,6 +84,7 @@ Namespace Mellaria.SAF.SAFTypeLibNET
         SAFMandatory
     End Enum
 
+    ' 2 and 3 are the numbers GRObjectCat gives its ID and its other indexed columns.
     Public Enum IndexTypeEnum
         SAFUniqueIndex = 1
         SAFPrimaryKeyIndex = 2
